@@ -241,6 +241,30 @@ Public NotInheritable Class ThisAddIn
         Return found
     End Function
 
+    ''' <summary>
+    ''' Opens a drawing that the user picks. A simulation gets its declarations read and the VBS
+    ''' stencils opened, each unless one of that file name is open already.
+    ''' </summary>
+    Private Sub OpenFile()
+        Dim dlg As New OpenFileDialog
+        dlg.Title = "Open With Stencils"
+        If dlg.ShowDialog <> DialogResult.OK Then Exit Sub
+
+        ' Cleared so DocumentOpened reads the declarations of the drawing opened.
+        systemCreated = False
+        Application.Documents.Open(dlg.FileName)
+        If IsBSFSimulation() Then
+            Dim openNames As String() = (From d As Document In Application.Documents Select d.Name).ToArray
+            For Each stencilName As String In stencilNames
+                If Not ContainsStencil(openNames, stencilName & ".vss") Then
+                    Application.Documents.OpenEx(String.Format("{0}\stc\{1}.vss", AppDir(), stencilName), CShort(VisOpenSaveArgs.visOpenDocked))
+                End If
+            Next
+        Else
+            GenerateNotBSFSimulationError()
+        End If
+    End Sub
+
     Private Sub GenerateCode()
 
         If Not Application.ActiveDocument Is Nothing Then
@@ -260,7 +284,7 @@ Public NotInheritable Class ThisAddIn
                     .WindowState = FormWindowState.Normal
                 End If
                 .Activate()
-                .GenerateCode(False)
+                .Compile(False)
             End With
 
         Else

@@ -248,7 +248,7 @@ Public NotInheritable Class CodeComposer
                 ' In a loop way, the body runs inside a While on the decision text. The branch
                 ' from GetLoopBody(True) is emitted once, after the loop.
                 If w.IsLoop Then
-                    If w.LoopSide <> DecideWay.LoopSideEnum.Both Then
+                    If w.LoopSide <> DecideWay.LoopSideEnum.LoopOnBothSides Then
                         trueCondition = ProcessWayListToCode(w.GetLoopBody(), decideCount)
                         falseCondition = ProcessWayListToCode(w.GetLoopBody(True), decideCount)
                         sb.AppendLine(VBCodeSyntaxe.CreateLoopWhile(decideText, trueCondition))

@@ -182,7 +182,7 @@ Friend NotInheritable Class DocumentAnalyser
         For Each dShape As Visio.Shape In dp.ActiveConnectedList.Filter(NameList)
             Dim CList As ConnectionList
             ' Only the outgoing connections of this decision shape.
-            CList = dp.ActiveConnections.Filter(dShape, ConnectionList.TypeEnum.Out)
+            CList = dp.ActiveConnections.Filter(dShape, ConnectionList.TypeEnum.From)
 
             If CList.Count <> 2 Then
                 GetOut = True

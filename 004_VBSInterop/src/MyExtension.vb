@@ -5,6 +5,7 @@ Friend Module MyExtensionMethods
     ''' reading value. A Nothing item throws NullReferenceException, and so does a Nothing value
     ''' once the list has an item.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ContainsInsensitive(ByVal list As IEnumerable(Of String), ByVal value As String) As Boolean
         Dim alreadyExist As Boolean = False
 

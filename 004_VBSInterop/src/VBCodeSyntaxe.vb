@@ -52,7 +52,7 @@ Class VBCodeSyntaxe
     Public Shared Function CreateProcedure(ByVal name As String, ByVal body As String, ByVal ParamArray args As String()) As String
         Return CreateMethodHelper(name, body, False, args)
     End Function
-    Public Shared Function CreateProcedure(ByVal name As String, ByVal body As String) As String
+    Public Shared Function CreateProcedure(ByVal name As String, Optional ByVal body As String = Nothing) As String
         Return CreateMethodHelper(name, body, False, Nothing)
     End Function
 

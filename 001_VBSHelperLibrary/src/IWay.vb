@@ -1,0 +1,3 @@
+'''<summary> Ein Wegabschnitt einer WayList: NormalWay oder DecideWay </summary>
+Public Interface IWay
+End Interface
