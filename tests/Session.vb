@@ -5,7 +5,7 @@ Imports VisioStandIn
 ''' The stand-in Visio program's host, run in this process with the add-in loaded as the program loads
 ''' it. A test types its commands and answers the windows they open: dialogs, message boxes.
 ''' </summary>
-Public NotInheritable Class Session
+Partial Public NotInheritable Class Session
     Implements IDisposable
 
     Public Shared ReadOnly AppDir As String = IO.Path.GetDirectoryName(GetType(Session).Assembly.Location)
@@ -70,6 +70,14 @@ Public NotInheritable Class Session
     Public Sub Click(ByVal form As Form, ByVal button As String)
         UI(Sub() Find(Of Button)(form, button).PerformClick())
     End Sub
+
+    ''' <summary>Clicks a button whose work opens a window; done once that window is closed.</summary>
+    Public Function BeginClick(ByVal form As Form, ByVal button As String) As Task(Of String)
+        Return Task.Run(Function()
+                            Click(form, button)
+                            Return button
+                        End Function)
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Host.Quit()

@@ -22,8 +22,8 @@ Public Class VBCodeNormalizer
 
         Dim indentLevel As Integer = 0
 
-        ' Only carriage returns split lines; a trailing line feed is removed by the Trim below.
-        For Each line As String In code.Split(New Char() {ChrW(13)})
+        ' Carriage returns and line feeds both split lines; the blank entries between them are dropped.
+        For Each line As String In code.Split(New Char() {ChrW(13), ChrW(10)})
             Dim aLine As String = line.Trim
             Dim command As String = Me.GetCommandName(line)
 

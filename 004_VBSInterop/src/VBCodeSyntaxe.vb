@@ -139,10 +139,10 @@ Class VBCodeSyntaxe
             sb.AppendLine(falseBody)
             sb.AppendLine("End If")
         ElseIf falseBody IsNot Nothing AndAlso falseBody.Length > 0 Then
-            ' arrFalseBody holds the true branch's lines and arrTrueBody the false branch's. Only
-            ' vbCrLf splits lines, so a body joined by bare line feeds counts as one line.
-            Dim arrFalseBody As String() = RemoveEmptyLine(Split(trueBody, vbCrLf))
-            Dim arrTrueBody As String() = RemoveEmptyLine(Split(falseBody, vbCrLf))
+            ' arrFalseBody holds the true branch's lines and arrTrueBody the false branch's. Lines
+            ' end with vbCrLf or a bare line feed.
+            Dim arrFalseBody As String() = RemoveEmptyLine(trueBody.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None))
+            Dim arrTrueBody As String() = RemoveEmptyLine(falseBody.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None))
             ' SameArrayText gives 0 when the true lines end with all the false lines, 1 for the
             ' reverse, and -1 otherwise. Trailing lines shared by both branches are then written
             ' once, after End If.
