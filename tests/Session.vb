@@ -79,6 +79,33 @@ Partial Public NotInheritable Class Session
                         End Function)
     End Function
 
+    ''' <summary>Answers the file dialog shown: types the path and presses Save or Open.</summary>
+    Public Sub AnswerFileDialog(ByVal path As String)
+        Dim dlg = WaitFor("DialogForm")
+        UI(Sub()
+               dlg.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+               dlg.Controls.OfType(Of Button).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+           End Sub)
+    End Sub
+
+    ''' <summary>A part of a window by its name: a control, a menu item or a dialog.</summary>
+    Public Shared Function Part(Of T)(ByVal form As Form, ByVal name As String) As T
+        Return CType(form.GetType.GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(form), T)
+    End Function
+
+    ''' <summary>Clicks a check box as a user does: it flips, then raises Click.</summary>
+    Public Sub Toggle(ByVal form As Form, ByVal name As String)
+        UI(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Find(Of CheckBox)(form, name), {EventArgs.Empty}))
+    End Sub
+
+    Public Function Rows(ByVal form As Form, ByVal grid As String) As String()
+        Return UI(Function() Find(Of DataGridView)(form, grid).Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))).ToArray)
+    End Function
+
+    Public Function Text(ByVal form As Form, ByVal control As String) As String
+        Return UI(Function() Find(Of Control)(form, control).Text)
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Host.Quit()
     End Sub

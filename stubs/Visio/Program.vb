@@ -90,8 +90,15 @@ Namespace VisioStandIn
             Return CType(_ui.Invoke(work), T)
         End Function
 
+        ''' <summary>Closes the windows left open and ends the UI thread.</summary>
         Public Sub Quit()
-            _ui.BeginInvoke(New MethodInvoker(AddressOf System.Windows.Forms.Application.ExitThread))
+            _ui.BeginInvoke(New MethodInvoker(
+                Sub()
+                    For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList
+                        f.Dispose()
+                    Next
+                    System.Windows.Forms.Application.ExitThread()
+                End Sub))
             _thread.Join(5000)
         End Sub
 
