@@ -28,7 +28,7 @@ Partial Public NotInheritable Class Session
     End Function
 
     Public Function Finish(ByVal command As Task(Of String)) As String
-        If Not command.Wait(60000) Then Throw New TimeoutException("The command did not finish.")
+        If Not command.Wait(60000) Then Throw New TimeoutException("The command did not finish: " & Answer())
         Return command.Result
     End Function
 

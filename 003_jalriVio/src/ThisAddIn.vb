@@ -786,7 +786,9 @@ Public NotInheritable Class ThisAddIn
                     ' Cell changed and the shape is a declare shape but the key was not found.
                     ' A new entry in a declare shape is added.
                     cellFlag = 0
-                    RaiseEvent BeforeDeclareChanged(cell.Shape, Nothing, declareFormula, cancelDeclareChange)
+                    ' An id left empty has nothing to check, so a rejected first id is not checked again.
+                    cancelDeclareChange = (declareFormula = "")
+                    If Not cancelDeclareChange Then RaiseEvent BeforeDeclareChanged(cell.Shape, Nothing, declareFormula, cancelDeclareChange)
                 Else
                     ' Cell changed and the shape is a declare shape and the key WAS found!
                     If declareFormula = "" Then
