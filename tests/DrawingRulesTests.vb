@@ -52,7 +52,10 @@ Public Class DrawingRulesTests
     <Fact>
     Public Sub IdIsCheckedWhenSet()
         s.NewSimulation("Shop", {"Arrival", "Departure"}, {"Line"})
-        Dim variable = Declaration("DECLARE GVAR", "Counter")
+        Dim variable = s.Drop("Expert", "DECLARE GVAR")
+        Assert.Equal("Please enter a valid name.", Answered(String.Format("set {0} Prop.id ""12""", variable)))
+        Assert.Equal("""""", s.Cell(variable, "Prop.id"))
+        s.SetCells(variable, "Prop.id", """Counter""")
         Assert.Equal("Please enter a valid name.", Answered(String.Format("set {0} Prop.id ""12""", variable)))
         Assert.Equal("""Counter""", s.Cell(variable, "Prop.id"))
 
