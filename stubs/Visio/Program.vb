@@ -99,7 +99,7 @@ Namespace VisioStandIn
                     Next
                     System.Windows.Forms.Application.ExitThread()
                 End Sub))
-            _thread.Join(5000)
+            _thread.Join(20000)
         End Sub
 
         ''' <summary>Runs one typed command on the UI thread and gives what it printed.</summary>
