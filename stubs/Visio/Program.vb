@@ -26,47 +26,45 @@ Namespace VisioStandIn
         End Function
     End Module
 
-    ''' <summary>The host: its Application, the loaded add-in, and a UI thread that runs the commands.</summary>
+    ''' <summary>The host: its Application, the loaded add-in, and the UI thread that runs the commands.</summary>
     Public Class Host
         Public Const AddInKey As String = "HKEY_CURRENT_USER\Software\Microsoft\Visio\AddIns\SOLROTIA.JalvoVan.VBSAddIn"
 
-        Private _ui As Control
-        Private _thread As Thread
+        ''' <summary>The one UI thread of the process; under Mono a second one does not end its loop.</summary>
+        Private Shared _ui As Control
+        ''' <summary>The windows seen open, kept to be closed on the UI thread when the host quits.</summary>
+        Private _windows As New List(Of Form)
 
         Public Property Visio As Visio.Application
         Public Property AddIn As Microsoft.Office.Tools.AddIn
 
         ''' <summary>
-        ''' Records the add-in's folder as its AppDir, then starts the UI thread, which loads the
-        ''' add-in and runs the message loop.
+        ''' Records the add-in's folder as its AppDir, starts the UI thread with its message loop, and
+        ''' loads the add-in on it.
         ''' </summary>
         Public Shared Function Start(ByVal addInPath As String) As Host
-            Dim host As New Host()
             Dim fullPath As String = IO.Path.GetFullPath(addInPath)
             Microsoft.Win32.Registry.SetValue(AddInKey, "AppDir", IO.Path.GetDirectoryName(fullPath))
-            Dim ready As New ManualResetEvent(False)
-            Dim failure As Exception = Nothing
-            host._thread = New Thread(
-                Sub()
-                    Try
-                        host._ui = New Control()
-                        host._ui.CreateControl()
-                        host.Load(fullPath)
-                    Catch ex As Exception
-                        failure = ex
-                    End Try
-                    ready.Set()
-                    If failure Is Nothing Then System.Windows.Forms.Application.Run()
-                End Sub)
-            host._thread.SetApartmentState(ApartmentState.STA)
-            host._thread.IsBackground = True
-            host._thread.Start()
-            ready.WaitOne()
-            If failure IsNot Nothing Then Throw New InvalidOperationException("The add-in did not load.", failure)
+            If _ui Is Nothing Then
+                Dim ready As New ManualResetEvent(False)
+                Dim thread As New Thread(
+                    Sub()
+                        _ui = New Control()
+                        _ui.CreateControl()
+                        ready.Set()
+                        System.Windows.Forms.Application.Run()
+                    End Sub)
+                thread.SetApartmentState(ApartmentState.STA)
+                thread.IsBackground = True
+                thread.Start()
+                ready.WaitOne()
+            End If
+            Dim host As New Host()
+            host.Invoke(Function() host.Load(fullPath))
             Return host
         End Function
 
-        Private Sub Load(ByVal path As String)
+        Private Function Load(ByVal path As String) As Boolean
             Visio = New Visio.Application()
             ' As the host does, the add-in's folder is where its references are found.
             Dim folder As String = IO.Path.GetDirectoryName(path)
@@ -83,23 +81,29 @@ Namespace VisioStandIn
             entry.Initialize()
             entry.InitializeDataBindings()
             entry.FinishInitialization()
-        End Sub
+            Return True
+        End Function
 
         ''' <summary>Runs work on the UI thread and waits for it, modal windows included.</summary>
         Public Function Invoke(Of T)(ByVal work As Func(Of T)) As T
-            Return CType(_ui.Invoke(work), T)
+            Return CType(_ui.Invoke(Function()
+                                        _windows.AddRange(System.Windows.Forms.Application.OpenForms.Cast(Of Form).Except(_windows).ToList)
+                                        Return work()
+                                    End Function), T)
         End Function
 
-        ''' <summary>Closes the windows left open and ends the UI thread.</summary>
+        ''' <summary>Closes the windows left open.</summary>
         Public Sub Quit()
-            _ui.BeginInvoke(New MethodInvoker(
-                Sub()
-                    For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList
-                        f.Dispose()
-                    Next
-                    System.Windows.Forms.Application.ExitThread()
-                End Sub))
-            _thread.Join(20000)
+            Invoke(Function()
+                       For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList
+                           f.Dispose()
+                       Next
+                       ' Under Mono a closed dialog finalized after the window that owned it crashes the process.
+                       For Each f In _windows
+                           GC.SuppressFinalize(f)
+                       Next
+                       Return True
+                   End Function)
         End Sub
 
         ''' <summary>Runs one typed command on the UI thread and gives what it printed.</summary>
