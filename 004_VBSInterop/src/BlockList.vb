@@ -14,17 +14,17 @@ Public NotInheritable Class BlockList
     End Sub
 
     Public Function Filter(ByVal blockType As BlockTypeEnum) As BlockList
-        Dim result As New BlockList
-        For i As Integer = 0 To _names.Count - 1
-            If _types(i) = blockType Then result.Add(_names(i), _types(i), _ways(i))
-        Next
-        Return result
+        Return Filter(Function(i) _types(i) = blockType)
     End Function
 
     Public Function Filter(ByVal connectWay As ConnectWayEnum) As BlockList
+        Return Filter(Function(i) _ways(i) = connectWay)
+    End Function
+
+    Private Function Filter(ByVal keep As Func(Of Integer, Boolean)) As BlockList
         Dim result As New BlockList
         For i As Integer = 0 To _names.Count - 1
-            If _ways(i) = connectWay Then result.Add(_names(i), _types(i), _ways(i))
+            If keep(i) Then result.Add(_names(i), _types(i), _ways(i))
         Next
         Return result
     End Function

@@ -30,9 +30,8 @@ Namespace Microsoft.Office.Core
     End Class
 
     Public Class CommandBarControls
-        Implements IEnumerable(Of CommandBarControl)
+        Inherits VisioStandIn.Items(Of CommandBarControl)
 
-        Private _list As New List(Of CommandBarControl)
 
         ''' <summary>Before is the 1-based position to insert at; without it the control goes last.</summary>
         Public Function Add(Optional ByVal Type As Object = Nothing, Optional ByVal Id As Object = Nothing,
@@ -65,26 +64,6 @@ Namespace Microsoft.Office.Core
                 End If
             Next
             Return Nothing
-        End Function
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As CommandBarControl
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of CommandBarControl) Implements IEnumerable(Of CommandBarControl).GetEnumerator
-            Return _list.ToList.GetEnumerator
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
         End Function
     End Class
 

@@ -119,10 +119,9 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Documents
-        Implements IEnumerable(Of Document)
+        Inherits VisioStandIn.Items(Of Document)
 
         Private _app As Application
-        Private _list As New List(Of Document)
         Private _drawings As Integer
 
         Friend Sub New(ByVal app As Application)
@@ -169,26 +168,6 @@ Namespace Microsoft.Office.Interop.Visio
             _app.ActiveDocument = doc
             _app.ActivePage = doc.Pages(1)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Document
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Document) Implements IEnumerable(Of Document).GetEnumerator
-            Return _list.ToList.GetEnumerator
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class Document
@@ -247,10 +226,9 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Pages
-        Implements IEnumerable(Of Page)
+        Inherits VisioStandIn.Items(Of Page)
 
         Private _doc As Document
-        Private _list As New List(Of Page)
 
         Friend Sub New(ByVal doc As Document)
             _doc = doc
@@ -261,26 +239,6 @@ Namespace Microsoft.Office.Interop.Visio
             Dim p As New Page(_doc, "Page-" & (_list.Count + 1))
             _list.Add(p)
             Return p
-        End Function
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Page
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Page) Implements IEnumerable(Of Page).GetEnumerator
-            Return _list.ToList.GetEnumerator
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
         End Function
     End Class
 
@@ -322,9 +280,8 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Shapes
-        Implements IEnumerable(Of Shape)
+        Inherits VisioStandIn.Items(Of Shape)
 
-        Private _list As New List(Of Shape)
 
         Friend Sub Add(ByVal s As Shape)
             _list.Add(s)
@@ -334,26 +291,12 @@ Namespace Microsoft.Office.Interop.Visio
             _list.Remove(s)
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
         ''' <summary>Finds a shape by its ID.</summary>
         Public ReadOnly Property ItemFromID(ByVal id As Integer) As Shape
             Get
                 Return _list.FirstOrDefault(Function(s) s.ID = id)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Shape) Implements IEnumerable(Of Shape).GetEnumerator
-            Return _list.ToList.GetEnumerator
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class Shape
@@ -527,25 +470,12 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Connects
-        Implements IEnumerable(Of Connect)
+        Inherits VisioStandIn.Items(Of Connect)
 
-        Private _list As List(Of Connect)
 
         Friend Sub New(ByVal list As IEnumerable(Of Connect))
-            _list = list.ToList
+            _list.AddRange(list)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Connect
-            Get
-                Return _list(index - 1)
-            End Get
-        End Property
 
         ''' <summary>The shape glued to by the first connect.</summary>
         Public ReadOnly Property ToSheet As Shape
@@ -553,14 +483,6 @@ Namespace Microsoft.Office.Interop.Visio
                 Return _list(0).ToSheet
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Connect) Implements IEnumerable(Of Connect).GetEnumerator
-            Return _list.GetEnumerator
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class Connect
@@ -575,9 +497,8 @@ Namespace Microsoft.Office.Interop.Visio
 
     ''' <summary>The masters of a stencil, read from its text file: one a line, NAME|row|row=formula.</summary>
     Public Class Masters
-        Implements IEnumerable(Of Master)
+        Inherits VisioStandIn.Items(Of Master)
 
-        Private _list As New List(Of Master)
 
         Friend Sub Load(ByVal lines As IEnumerable(Of String))
             For Each line In lines.Where(Function(l) l.Trim.Length > 0)
@@ -592,27 +513,13 @@ Namespace Microsoft.Office.Interop.Visio
             Next
         End Sub
 
-        Default Public ReadOnly Property Item(ByVal name As String) As Master
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As Master
             Get
                 Dim m = _list.FirstOrDefault(Function(x) x.Name = name)
                 If m Is Nothing Then Throw New ArgumentException("Object name not found.", name)
                 Return m
             End Get
         End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Master) Implements IEnumerable(Of Master).GetEnumerator
-            Return _list.GetEnumerator
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class Master
