@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class BSFSimulation
     ''' <summary>The digits that times and priorities are rounded to.</summary>
-    Public Shared Property DecimalDigits As Integer = 2
+    Public Shared Property DecimalDigits As Integer
 
     Private _queues As New QueueList
     Private _resources As New ResourceList
