@@ -282,7 +282,6 @@ Namespace Microsoft.Office.Interop.Visio
     Public Class Shapes
         Inherits VisioStandIn.Items(Of Shape)
 
-
         Friend Sub Add(ByVal s As Shape)
             _list.Add(s)
         End Sub
@@ -472,7 +471,6 @@ Namespace Microsoft.Office.Interop.Visio
     Public Class Connects
         Inherits VisioStandIn.Items(Of Connect)
 
-
         Friend Sub New(ByVal list As IEnumerable(Of Connect))
             _list.AddRange(list)
         End Sub
@@ -498,7 +496,6 @@ Namespace Microsoft.Office.Interop.Visio
     ''' <summary>The masters of a stencil, read from its text file: one a line, NAME|row|row=formula.</summary>
     Public Class Masters
         Inherits VisioStandIn.Items(Of Master)
-
 
         Friend Sub Load(ByVal lines As IEnumerable(Of String))
             For Each line In lines.Where(Function(l) l.Trim.Length > 0)
