@@ -64,6 +64,17 @@ Public Class AddInTests
     End Sub
 
     <Fact>
+    Public Sub NewSimulationWithoutEventsKeepsTheMainFlowchart()
+        s.NewSimulation("Empty", {}, {})
+        Assert.Equal("Main", s.UI(Function() s.Visio.ActiveDocument.Pages(1).Name))
+        Dim main = s.Run("show")
+        For Each shape In {"7 PLAN ""Plan  @ 0""", "9 DECIDE ""EventTime <= SimLength""", "13 ASSIGN ""SimTime = EventTime""",
+                           "Arrow """" 6 -> 7", "Arrow.15 """" 7 -> 8", "Arrow.21 """" 10 -> 12", "22 DECLARE GVAR.22 ""Variable SimSeed"""}
+            Assert.Contains(shape, main)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub NewSimulationRejectsBadInput()
         Dim run = s.Begin("click New Simulation")
         Dim dlg = s.WaitFor("NewSimulation")

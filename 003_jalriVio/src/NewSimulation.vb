@@ -352,6 +352,11 @@ Public Class NewSimulation
         grdResources.Rows(e.RowIndex).Cells(1).Value = 1
     End Sub
 
+    ' Mono raises no RowsAdded for a row that the user adds, only UserAddedRow.
+    Private Sub grdResources_UserAddedRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles grdResources.UserAddedRow
+        e.Row.Cells(1).Value = 1
+    End Sub
+
     Private Sub grdResources_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles grdResources.CellValidating
         If e.ColumnIndex = 0 Then
             ValidateName(sender, e)
@@ -371,6 +376,10 @@ Public Class NewSimulation
     Private Sub grdSeeds_RowsAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowsAddedEventArgs) Handles grdSeeds.RowsAdded
         ' Next's upper bound is exclusive, so seeds fall between 1 and 32767.
         grdSeeds.Rows(e.RowIndex).Cells(1).Value = New Random().Next(1, 32768)
+    End Sub
+
+    Private Sub grdSeeds_UserAddedRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles grdSeeds.UserAddedRow
+        e.Row.Cells(1).Value = New Random().Next(1, 32768)
     End Sub
 
     '   Ckek if the time length is a number

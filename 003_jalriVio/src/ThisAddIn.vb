@@ -212,7 +212,8 @@ Public NotInheritable Class ThisAddIn
     Private Sub CreateNewSimulation()
         Dim dlg As NewSimulation = New NewSimulation(Me.Application)
         ' Cleared so shapes placed while the new file is built are not deleted for lacking a
-        ' declare, and so DocumentChanged initializes the new simulation.
+        ' declare. DocumentChanged is not handled meanwhile, since it would set it again when
+        ' the new file gets its Category; ShapeAdded fills declareList.
         systemCreated = False
         If dlg.ShowDialog = DialogResult.OK Then
 
@@ -220,7 +221,9 @@ Public NotInheritable Class ThisAddIn
 
 
             'Concern about memory handling.
+            RemoveHandler Application.DocumentChanged, AddressOf Application_DocumentChanged
             dlg.CreateFile()
+            AddHandler Application.DocumentChanged, AddressOf Application_DocumentChanged
         End If
         dlg = Nothing
         ' Set even when the dialog is cancelled.
