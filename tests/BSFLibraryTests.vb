@@ -53,6 +53,13 @@ Public Class BSFLibraryTests
             Assert.Equal("""Event ID"",""EventName"",""ExecutedAt""", history(0))
             Assert.Equal("""6"",""Departure"",""15""", history(6))
 
+            ' A file that cannot be written is reported, and the window stays usable.
+            Dim failed = s.BeginClick(report, "btnExport")
+            s.AnswerFileDialog("/proc/report.csv")
+            Assert.Contains("/proc/report.csv", s.Answer())
+            failed.Wait()
+            Assert.Equal(Cursors.Default, s.UI(Function() report.Cursor))
+
             s.Click(report, "btnClose")
             Assert.True(shown.Wait(10000))
         End Using
@@ -83,6 +90,15 @@ Public Class BSFLibraryTests
             Assert.Equal(If(type = QueueTypeEnum.FIFO, {"a", "b", "c", "late"}, {"c", "b", "a", "late"}), order.ToArray)
             Assert.Null(queue.Dequeue())
         Next
+
+        ' Customers with equal priorities leave in the order they came, however many wait.
+        BSFSimulation.DecimalDigits = 0
+        Dim line As New QueueList
+        line.Initialize("Line")
+        For arrival As Integer = 1 To 40
+            line.Insert("Line", 0, 0, arrival)
+        Next
+        Assert.Equal(Enumerable.Range(1, 40).Select(Function(i) CDbl(i)).ToArray, Enumerable.Range(1, 40).Select(Function(i) line.Remove("Line", 50).Value.Value).ToArray)
     End Sub
 
     <Fact>

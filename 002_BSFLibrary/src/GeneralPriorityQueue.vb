@@ -47,8 +47,9 @@ Public Class GeneralPriorityQueue(Of K As IComparable(Of K), V)
         Else
             _list(priority).Add(value)
             ' The bucket is re-sorted on every add, so within one key FIFO takes the smallest
-            ' value and LIFO the largest, not the first or last inserted.
-            _list(priority).Sort()
+            ' value and LIFO the largest, not the first or last inserted. The sort is stable:
+            ' values that compare equal keep the order they came in.
+            _list(priority) = _list(priority).OrderBy(Function(item) item).ToList
         End If
         _count = _count + 1
         RaiseEvent OnEnqueue(priority, value)

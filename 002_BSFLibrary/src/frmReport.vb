@@ -56,7 +56,7 @@ Public Class frmReport
                     ' comma-decimal culture 2,5 becomes "2.5" and stays one field.
                     row = row + """" + CStr(C.Value).Replace(",", ".") + """"
                 Else
-                    row = row & ("""" & C.Value & """")
+                    row = row & ("""" & CStr(C.Value).Replace("""", """""") & """")
                 End If
             Next
             ' A row with no cells leaves row as Nothing and is not written.
@@ -80,9 +80,10 @@ Public Class frmReport
             ' Any dialog result other than Cancel writes the file.
             If .ShowDialog <> DialogResult.Cancel Then
                 Me.Cursor = Cursors.WaitCursor
-                Dim writer As New System.IO.StreamWriter(.FileName)
-                writer.AutoFlush = False
+                Dim writer As System.IO.StreamWriter = Nothing
                 Try
+                    writer = New System.IO.StreamWriter(.FileName)
+                    writer.AutoFlush = False
                     ' Tab index 0 is Statistics; any other tab exports the history grid.
                     writer.Write(GridToCSV(IIf(TabControl1.SelectedIndex = 0, grdStatistics, grdHistory)))
                     writer.Flush()
@@ -91,6 +92,8 @@ Public Class frmReport
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
                 Finally
+                    ' Closes the file also when writing it failed.
+                    If writer IsNot Nothing Then writer.Close()
                     writer = Nothing
                     Me.Cursor = Cursors.Default
                 End Try
