@@ -100,9 +100,31 @@ Public Class AddInTests
         Assert.Equal("Please enter a numerical value.", s.Answer())
         ok.Wait()
         Assert.True(s.UI(Function() dlg.Visible))
+        ' Enter in the name field checks the length as Ok does.
+        Dim enterKey = Task.Run(Sub() s.UI(Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Session.Find(Of TextBox)(dlg, "txtName"), {New KeyEventArgs(Keys.Enter)})))
+        Assert.Equal("Please enter a numerical value.", s.Answer())
+        enterKey.Wait()
+        Assert.True(s.UI(Function() dlg.Visible))
         s.Click(dlg, "btnClose")
         s.Finish(run)
         Assert.Equal("", s.Run("docs"))
+    End Sub
+
+    <Fact>
+    Public Sub NewSimulationNeedsTheAppDir()
+        Using key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Visio\AddIns\SOLROTIA.JalvoVan.VBSAddIn", True)
+            key.DeleteValue("AppDir")
+        End Using
+        Try
+            Dim run = s.Begin("click New Simulation")
+            Dim dlg = s.WaitFor("NewSimulation")
+            s.UI(Sub() Session.Find(Of TextBox)(dlg, "txtName").Text = "Bank")
+            s.Click(dlg, "btnOk")
+            Assert.Equal("Error acessing the 'AppDir' in the registry.", s.Answer())
+            Assert.DoesNotContain("error", s.Finish(run))
+        Finally
+            Microsoft.Win32.Registry.SetValue(VisioStandIn.Host.AddInKey, "AppDir", Session.AppDir)
+        End Try
     End Sub
 
     <Fact>

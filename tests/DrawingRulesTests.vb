@@ -151,6 +151,10 @@ Public Class DrawingRulesTests
             maker.NewSimulation("Shop", {"Arrival"}, {"Line"})
             maker.Run("save " & path)
         End Using
+        ' A New Simulation cancelled first changes nothing.
+        Dim cancelled = s.Begin("click New Simulation")
+        s.Click(s.WaitFor("NewSimulation"), "btnClose")
+        s.Finish(cancelled)
         s.Run("open " & path)
         s.Run("open " & IO.Path.Combine(Session.AppDir, "stc", "Queue.vss"))
         Dim insert = s.Drop("Queue", "INSERT")

@@ -52,6 +52,11 @@ Public Class NewSimulation
 
         'Open all the used stencils
         AddStencils()
+        ' Without them there is nothing to drop; AddStencils has said why.
+        If stencilDocument(StencilEnum.Links) Is Nothing Then
+            Cursor = Cursors.Default
+            Exit Sub
+        End If
 
         'Add the events, resources and queues
         AddEvents()
@@ -103,7 +108,8 @@ Public Class NewSimulation
 
     Private Sub AddStencils()
         Dim path As String = AppDir()
-        If path IsNot Nothing Then
+        ' A missing or empty AppDir gives Nothing or "", both equal to "" here.
+        If path <> "" Then
             Dim stencilName As String
             For i As Integer = 0 To stencilNames.GetUpperBound(0)
                 stencilName = stencilNames(i)
@@ -331,8 +337,8 @@ Public Class NewSimulation
     '   Makes 'enter' accept the dialog on the txtName Text Field.
     Private Sub txtName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtName.KeyDown
         If e.KeyCode = Keys.Enter Then
-            ' Setting DialogResult closes the modal dialog with OK.
-            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+            ' As the Ok button does: the dialog closes with OK only when the length is a number.
+            btnOk.PerformClick()
         End If
     End Sub
 

@@ -11,8 +11,8 @@ Module SharedCode
     ' Per-user key; GetValue returns Nothing when the key or value is absent.
     rst = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Visio\AddIns\SOLROTIA.JalvoVan.VBSAddIn", "AppDir", Nothing))
     ' Removes only one trailing backslash, so "C:\App\" becomes "C:\App" and callers can append
-    ' "\file".
-    If rst.Last = "\" Then rst = rst.Substring(0, rst.Length - 1) 'remove a \ final, se existir..
+    ' "\file". A missing or empty value is given back as it is.
+    If rst <> "" AndAlso rst.Last = "\" Then rst = rst.Substring(0, rst.Length - 1) 'remove a \ final, se existir..
     Return rst
   End Function
 

@@ -55,16 +55,18 @@ Public NotInheritable Class ThisAddIn
     Private Sub AddMenuBar()
         Dim position As Integer = 1
         visioMenuBar = Application.CommandBars.ActiveMenuBar
-        ' Adds custom menu item right before the Help menu.
-        position = visioMenuBar.Controls.Count - 1
         Try
-            bsfMenuBar = Application.CommandBars.ActiveMenuBar.FindControl(Tag:="BSFMenu")
+            bsfMenuBar = Application.CommandBars.ActiveMenuBar.FindControl(Tag:="VBS")
             'this avoids having 2 menus
             If Not bsfMenuBar Is Nothing Then bsfMenuBar.Delete(True)
-            ' If the BSFMenu is not deleted, the method crashes (bug?)
+            ' The menu of an earlier start is gone, so a new one is added below.
+            bsfMenuBar = Nothing
+            ' If the old menu is not deleted, the method crashes (bug?)
         Catch ex As Exception
             MsgBox(ex.Message, vbExclamation)
         End Try
+        ' Adds custom menu item right before the Help menu, the last one once an earlier menu is gone.
+        position = visioMenuBar.Controls.Count
 
         If bsfMenuBar Is Nothing Then
             ' Add our custom menu and buttons.
@@ -211,11 +213,11 @@ Public NotInheritable Class ThisAddIn
 
     Private Sub CreateNewSimulation()
         Dim dlg As NewSimulation = New NewSimulation(Me.Application)
-        ' Cleared so shapes placed while the new file is built are not deleted for lacking a
-        ' declare. DocumentChanged is not handled meanwhile, since it would set it again when
-        ' the new file gets its Category; ShapeAdded fills declareList.
-        systemCreated = False
         If dlg.ShowDialog = DialogResult.OK Then
+            ' Cleared so shapes placed while the new file is built are not deleted for lacking a
+            ' declare. DocumentChanged is not handled meanwhile, since it would set it again when
+            ' the new file gets its Category; ShapeAdded fills declareList.
+            systemCreated = False
 
             declareList.Clear()
 
@@ -224,10 +226,10 @@ Public NotInheritable Class ThisAddIn
             RemoveHandler Application.DocumentChanged, AddressOf Application_DocumentChanged
             dlg.CreateFile()
             AddHandler Application.DocumentChanged, AddressOf Application_DocumentChanged
+            systemCreated = True
         End If
+        ' A cancelled dialog leaves the state as it was.
         dlg = Nothing
-        ' Set even when the dialog is cancelled.
-        systemCreated = True
     End Sub
 
     Private Function ContainsStencil(ByVal stencilArray As String(), ByVal docName As String) As Boolean
@@ -634,8 +636,9 @@ Public NotInheritable Class ThisAddIn
             'case null value or invalid name
             cancel = True
             ' With cancel set, CellChanged writes the previous id back, and ShapeAdded keeps the
-            ' shape without an id.
-            shape.Cells("Prop.id").Formula = ""
+            ' shape without an id. Only a declare with no id yet is cleared here: clearing a
+            ' renamed one would read as deleting its id.
+            If oldId Is Nothing Then shape.Cells("Prop.id").Formula = ""
             If isValid Then
                 ShowDuplicatedIdError(shape, newID)
             Else
@@ -915,8 +918,9 @@ Public NotInheritable Class ThisAddIn
 
             Else
 
-                ' A rejected id leaves the shape on the page, tracked without an id.
-                declareList.Add(shape, Nothing)
+                ' A rejected id leaves the shape on the page, tracked without an id. The cell
+                ' change that cleared the id may have tracked it already.
+                declareList(shape) = Nothing
                 shape.Cells("Prop.id").Formula = ""
                 RaiseEvent AfterShapeCreate(shape, True)
             End If
