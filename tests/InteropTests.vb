@@ -1,3 +1,4 @@
+Imports System.Threading.Tasks
 Imports VBSHelperLibrary
 Imports VBSInterop
 
@@ -53,7 +54,7 @@ Public Class InteropTests
         Assert.Equal({"Error|'Missing' is not declared. It may be inaccessible due to its protection level.|Script line: 3",
                       "Error|The script must be a module with the name 'Simulation'.|Script",
                       "Error|Could not locate the 'Main()' procedure in the script.|Script",
-                      "Warning|boom|Script", "Warning|from a file|Script",
+                      "Error|boom|Script", "Error|from a file|Script",
                       String.Format("Error|Could not find the file '{0}.missing'|Script", file)}, ScriptErrors(processor))
     End Sub
 
@@ -121,6 +122,18 @@ Public Class InteropTests
         Assert.Equal({"In the decision shapes you must use the appropriate connectores."}, decision({"Arrow (T)", "Arrow"}))
         Assert.Equal({"In the decision shapes you must use distinct connectores."}, decision({"Arrow (T)", "Arrow (T)"}))
         Assert.Equal({"In the decision shapes you must connect distinct shapes, avoiding infinite loop conditions."}, decision({"Arrow (T) same", "Arrow (F) same"}))
+
+        ' Each decision shape is checked on its own: one with a single outcome leads to one whose two
+        ' outcomes reach the same shape.
+        Dim chain = Sketch.Simulation()
+        Dim first = chain.Add(2, "DECIDE", "arg1=1", "comparer==", "arg2=1")
+        Dim second = chain.Add(2, "DECIDE", "arg1=1", "comparer==", "arg2=1")
+        chain.Shape(2, "Arrow").Delete()
+        chain.Link("Arrow", chain.Shape(2, "EVENT"), first)
+        chain.Link("Arrow (T)", first, second, chain.Shape(2, "RETURN"))
+        chain.Link("Arrow (F)", second, chain.Shape(2, "RETURN"))
+        Assert.Equal({"The decision shapes must have two connection points instead of 1.",
+                      "In the decision shapes you must connect distinct shapes, avoiding infinite loop conditions."}, chain.Errors.Where(Function(e) e.Contains("decision")).ToArray)
     End Sub
 
     <Fact>
@@ -147,6 +160,18 @@ Public Class InteropTests
                       "You must specify the EventId in the 'DECLARE EVENT.32' shape.",
                       "In the 'DECLARE EVENT.33' shape you are specifying a 'E' EventId that already exists in the event list."}, s.Errors)
         Assert.Contains("Max_Desk = 2", s.Code)
+
+        ' An event whose id is not a procedure name as it stands gets one procedure, and a local
+        ' variable may hold a value past the range of an Integer.
+        s = Sketch.Simulation()
+        For Each shape In {s.Shape(1, "DECLARE EVENT"), s.Shape(1, "PLAN"), s.Shape(2, "EVENT")}
+            shape.Cells("Prop.id").Formula = """Walk In"""
+        Next
+        s.Add(2, "DECLARE GVAR", "id=Big", "value=3000000000.0")
+        Assert.Empty(s.Errors)
+        Assert.Equal(1, s.Code.Split({vbLf}, StringSplitOptions.None).Count(Function(line) line.Trim = "Sub Walk_In()"))
+        Assert.Contains("Dim Big As Double = 3000000000", s.Code)
+        Assert.Equal(0, Scripting.CompileScript(s.Code, Scripting.LanguagesEnum.VB).Errors.Count)
     End Sub
 
     <Fact>
@@ -166,6 +191,7 @@ Public Class InteropTests
                s.Add(2, "RELEASE", "id=Desk"),
                s.Add(2, "PLAN", "id=F", "duration=-1"),
                s.Add(2, "DECIDE", "arg1=""a""", "comparer==", "arg2=b"),
+               s.Add(2, "ASSIGN", "id=SimTime", "operator=mod", "arg1=1"),
                s.Shape(2, "RETURN"))
         ' The DECIDE in a straight line also breaks the decision rules.
         Assert.Equal({"The decision shapes must have two connection points instead of 1.",
@@ -183,7 +209,8 @@ Public Class InteropTests
                       "In the 'RELEASE' shape you are specifying a 'Desk' ResourceId that doesn't exists in the resources list.",
                       "In the 'PLAN' shape you are trying to plan an event ('F') that doesn't exist in the event list.",
                       "You must specify an integer value or a valid VariableId in the 'PLAN' shape for the duration.",
-                      "You must specify an integer value or a valid VariableId in the 'DECIDE' shape for the Argument2."}, s.Errors)
+                      "You must specify an integer value or a valid VariableId in the 'DECIDE' shape for the Argument2.",
+                      "You must specify a valid operator in the 'ASSIGN.14' shape."}, s.Errors)
         ' The division by zero is reported but still written.
         Assert.Contains("SimTime = SimTime / 0", s.Code)
 
@@ -212,6 +239,18 @@ Public Class InteropTests
         Assert.Contains(Lines("        If SimTime > 1 Then", "            Simulation.Resources.Insert(""Teller"", 1, SimTime)",
                               "        End If", "", "        Simulation.Resources.Remove(""Teller"", SimTime)"), Lines(s.Code))
         Assert.Contains(Lines("        Do While EventTime <= SimLength", "            SimTime = EventTime"), Lines(s.Code))
+
+        ' Branches that end differently keep If and Else, and no window stops the compile.
+        Dim apart = Sketch.Simulation()
+        apart.Add(1, "DECLARE RESOURCE", "id=Teller", "units=1")
+        Dim choice = apart.Add(2, "DECIDE", "arg1=SimTime", "comparer=>", "arg2=1")
+        apart.Shape(2, "Arrow").Delete()
+        apart.Link("Arrow", apart.Shape(2, "EVENT"), choice)
+        apart.Link("Arrow (T)", choice, apart.Add(2, "SEIZE", "id=Teller", "duration=1"), apart.Shape(2, "RETURN"))
+        apart.Link("Arrow (F)", choice, apart.Add(2, "RELEASE", "id=Teller"), apart.Shape(2, "RETURN"))
+        Assert.True(Task.Run(Sub() apart.Compile(compact:=True)).Wait(20000))
+        Assert.Contains(Lines("        If SimTime > 1 Then", "            Simulation.Resources.Insert(""Teller"", 1, SimTime)", "        Else",
+                              "            Simulation.Resources.Remove(""Teller"", SimTime)", "        End If"), Lines(apart.Code))
     End Sub
 
     Private Shared Function Lines(ByVal ParamArray text As String()) As String
@@ -240,6 +279,53 @@ Public Class InteropTests
         Assert.False(branch.IsLoop)
         Assert.Equal("RETURN", names(branch.TrueSide))
         Assert.Equal("REMOVE,RETURN", names(branch.FalseSide))
+
+        ' Loops with no decision in them end the walks where they close.
+        Dim remove = s.Shape(2, "REMOVE")
+        s.Link("Arrow", remove, s.Add(2, "ASSIGN"), remove)
+        Dim straight As New Sketch("Main")
+        Dim assign = straight.Add(1, "ASSIGN")
+        straight.Link("Arrow", straight.Add(1, "EVENT"), assign, straight.Add(1, "REMOVE"), assign)
+        Dim walks = Task.Run(Sub()
+                                 Dim connections = New ShapeContainer(s.Doc, 2).Connections
+                                 page = connections.GetWayList("EVENT", decides, "ARROW (T)")
+                                 Assert.Equal("REMOVE,ASSIGN", names(DirectCast(page(page.Count - 1), DecideWay).FalseSide))
+                                 Assert.Equal({"REMOVE", "ASSIGN"}, connections.Filter(remove, s.Shape(2, "RETURN")).Select(Function(x) x.NameU))
+                                 Assert.Equal("EVENT,ASSIGN,REMOVE", names(New ShapeContainer(straight.Doc, 1).Connections.GetWayList("EVENT", decides, "ARROW (T)")))
+                             End Sub)
+        Assert.True(walks.Wait(10000))
+    End Sub
+
+    <Fact>
+    Public Sub NestedDecisionsMakeNestedBlocks()
+        ' On page E a loop on SimTime < 5 runs A, then a decision on EventTime < SimTime. Its True side
+        ' runs B and goes back to itself (a loop in the loop) or to the outer decision (an If in the
+        ' loop); its False side runs C and goes back to the outer decision.
+        Dim code = Function(innerLoop As Boolean) As String
+                       Dim s = Sketch.Simulation()
+                       s.Shape(2, "Arrow").Delete()
+                       Dim outer = s.Add(2, "DECIDE", "arg1=SimTime", "comparer=<", "arg2=5")
+                       Dim inner = s.Add(2, "DECIDE", "arg1=EventTime", "comparer=<", "arg2=SimTime")
+                       s.Link("Arrow", s.Shape(2, "EVENT"), outer)
+                       s.Link("Arrow (F)", outer, s.Shape(2, "RETURN"))
+                       s.Link("Arrow (T)", outer, s.Add(2, "ASSIGN", "id=SimTime", "operator=+", "arg1=SimTime", "arg2=1"), inner)
+                       s.Link("Arrow (T)", inner, s.Add(2, "ASSIGN", "id=EventTime", "operator=+", "arg1=EventTime", "arg2=1"), If(innerLoop, inner, outer))
+                       s.Link("Arrow (F)", inner, s.Add(2, "ASSIGN", "id=SimTime", "operator=assign", "arg1=EventTime"), outer)
+                       Assert.Empty(s.Errors)
+                       Assert.Equal(0, Scripting.CompileScript(s.Code, Scripting.LanguagesEnum.VB).Errors.Count)
+                       Return Lines(s.Code)
+                   End Function
+        Assert.Contains(Lines("        Do While SimTime < 5", "            SimTime = SimTime + 1", "", "            Do While EventTime < SimTime",
+                              "                EventTime = EventTime + 1", "            Loop", "", "            SimTime = EventTime", "        Loop"), code(True))
+        Assert.Contains(Lines("        Do While SimTime < 5", "            SimTime = SimTime + 1", "", "            If EventTime < SimTime Then",
+                              "                EventTime = EventTime + 1", "            Else", "                SimTime = EventTime", "            End If", "", "        Loop"), code(False))
+    End Sub
+
+    <Fact>
+    Public Sub NormalizerIndentsEveryBlock()
+        Dim text = String.Join(vbLf, "Sub Count()", "For i = 1 To 2", "If i = 1 Then n = 0", "Do", "n = n + i", "Loop Until n > 3", "Next i", "n = 1", "End Sub")
+        Assert.Equal(Lines("Sub Count()", "", "    For i = 1 To 2", "        If i = 1 Then n = 0", "", "        Do", "            n = n + i", "        Loop Until n > 3", "",
+                           "    Next i", "", "    n = 1", "End Sub"), Lines(New VBCodeNormalizer(text).NormalizedText))
     End Sub
 
     <Fact>

@@ -7,6 +7,10 @@ Imports Microsoft.Office.Interop.Visio
 Public NotInheritable Class ConnectionList
     Implements IEnumerable(Of Connection)
     Private _list As List(Of Connection)
+    ''' <summary>
+    ''' The decide ways that DecideWayHelper is building, each with the side it is walking.
+    ''' </summary>
+    Private _walking As New Dictionary(Of DecideWay, WayList)
 
     Sub New()
         _list = New List(Of Connection)
@@ -135,8 +139,9 @@ Public NotInheritable Class ConnectionList
 
         ' Follows the single outgoing connection of each shape. The result includes fromShape and
         ' excludes toShape. For A->B->C, Filter(A, C) gives {A, B}. If a shape on the way has no
-        ' outgoing connection, FindConnection returns Nothing and .To throws.
-        While Not shapeAtual Is toShape
+        ' outgoing connection, FindConnection returns Nothing and .To throws. A walk that comes back
+        ' to a shape it passed stops there, without toShape.
+        While Not shapeAtual Is toShape AndAlso Not list.Contains(shapeAtual)
             list.Add(shapeAtual)
             shapeAtual = FindConnection(shapeAtual).To
 
@@ -302,6 +307,7 @@ Public NotInheritable Class ConnectionList
     Public Function GetWayList(ByVal firtShapeName As String, ByVal decideShapesNames As String(), ByVal trueArrow As String) As WayList
         Dim currentConnection As Connection
         Dim list As New WayList
+        Dim walked As New List(Of Shape)
 
         ' Verifica se há conexão entre os dois shapes principais.
         currentConnection = FindFirstConnection(firtShapeName)
@@ -314,8 +320,10 @@ Public NotInheritable Class ConnectionList
 
         ' Walks straight ahead until the first decide shape or a shape with no outgoing
         ' connection. Everything after the first decide is built by DecideWayHelper. For S->A->D,
-        ' with D a decide, the list is S, A, D, D and then DecideWay(D).
-        While currentConnection IsNot Nothing
+        ' with D a decide, the list is S, A, D, D and then DecideWay(D). A shape met again closes a
+        ' loop with no decide in it, so the walk stops there.
+        While currentConnection IsNot Nothing AndAlso Not walked.Contains(currentConnection.To)
+            walked.Add(currentConnection.To)
             ' Caso a conexão seja encontrada,
             ' então é feita a busca pelo próximo
             ' shape, ou seja, o toShape.
@@ -352,14 +360,15 @@ Public NotInheritable Class ConnectionList
         Dim connections() As Connection = (From it In _list Where it.From Is shape Select it).ToArray
         Dim connectionLatest As Connection = Nothing
         Dim sideList As WayList
-        ' DecideParent is set first because each path is checked against it to detect a loop back
-        ' to this decide.
+        ' DecideParent is set first because each path is checked against it, and against the
+        ' decides being built around this one, to detect a loop back to a decide.
         Dim returnValue As New DecideWay With {.DecideParent = shape} ' Valor de entrada
 
         For Each it As Connection In connections
             ' Each side starts from one of the decide's outgoing connections and walks forward
             ' from there.
             connectionLatest = it
+            Dim walked As New List(Of Shape)
 
             ' The arrow type is upper-cased on both sides, so the comparison with trueArrow
             ' ignores case. Any other arrow type goes to FalseSide. If two arrows are both the
@@ -374,30 +383,32 @@ Public NotInheritable Class ConnectionList
             Else
                 sideList = returnValue.FalseSide
             End If
+            _walking(returnValue) = sideList
 
             ' Enquanto não acabar uma conexão, vai adicionando shapes
-            ' à sideList.
-            While connectionLatest IsNot Nothing
+            ' à sideList. A shape met again closes a loop with no decide in it.
+            While connectionLatest IsNot Nothing AndAlso Not walked.Contains(connectionLatest.To)
+                walked.Add(connectionLatest.To)
                 ' Se o caminho cair no decideParent (que inicia o processo, é o loop).
                 ' Normalmente deverá entrar somente uma vez para evitar erro de infinity loop.
-                If connectionLatest.To Is returnValue.DecideParent Then
-                    ' Adiciona o loop no lado True ou False.
-                    If returnValue.LoopSide = DecideWay.LoopSideEnum.IsNotLoop Then
+                ' A path that comes back to a decide that this one lies on a side of closes the
+                ' loop of that decide.
+                Dim loopWay As DecideWay = _walking.Keys.FirstOrDefault(Function(w) w.DecideParent Is connectionLatest.To)
+                If loopWay IsNot Nothing Then
+                    ' Adiciona o loop no lado True ou False. The side that decide is walking is
+                    ' compared by reference to find which side loops.
+                    Dim loopSide As DecideWay.LoopSideEnum = DecideWay.LoopSideEnum.LoopOnFalseSide
+                    If _walking(loopWay) Is loopWay.TrueSide Then loopSide = DecideWay.LoopSideEnum.LoopOnTrueSide
+                    If loopWay.LoopSide = DecideWay.LoopSideEnum.IsNotLoop OrElse loopWay.LoopSide = loopSide Then
                         ' Caso seja a primeira vez que está entrando em loop.
-                        If sideList Is returnValue.TrueSide Then
-                            ' sideList is compared by reference to find which side loops. If a
-                            ' second path also loops back, LoopSide becomes LoopOnBothSides.
-                            returnValue.LoopSide = DecideWay.LoopSideEnum.LoopOnTrueSide
-                        Else
-                            returnValue.LoopSide = DecideWay.LoopSideEnum.LoopOnFalseSide
-                        End If
+                        loopWay.LoopSide = loopSide
                     Else
-                        ' Caso já tenha entrado em loop, então
+                        ' Caso já tenha entrado em loop (on the other side), então
                         ' passa a ser loop nos dois lados (true e false).
-                        returnValue.LoopSide = DecideWay.LoopSideEnum.LoopOnBothSides
+                        loopWay.LoopSide = DecideWay.LoopSideEnum.LoopOnBothSides
                     End If
-                    ' A path that returns to its own decide ends here. The decide itself is not
-                    ' added to the side.
+                    ' A path that returns to a decide being built ends here. The decide itself is
+                    ' not added to the side.
                     Exit While
                 Else
                     ' Normal shape.
@@ -415,14 +426,15 @@ Public NotInheritable Class ConnectionList
 
                     ' Caso o shape seja um DECIDE
                     If x Then
-                        ' One recursion level per nested decide. The nested DecideWay takes over
-                        ' the rest of this path.
+                        ' One recursion level per nested decide, never one being built. The
+                        ' nested DecideWay takes over the rest of this path.
                         sideList.Add(DecideWayHelper(connectionLatest.From, decideShapesNames, trueArrow))
                         Exit While
                     End If
                 End If
             End While
         Next
+        _walking.Remove(returnValue)
 
         Return returnValue
     End Function

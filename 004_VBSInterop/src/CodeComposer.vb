@@ -175,7 +175,7 @@ Public NotInheritable Class CodeComposer
         If isEvent Then
             If eventName.Length > 0 Then
                 If eventList.ContainsInsensitive(eventName) Then
-                    If Not methodList.ContainsInsensitive(eventName) Then
+                    If Not methodList.ContainsInsensitive(VBCodeSyntaxe.NormalizeMethodName(eventName)) Then
                         Dim sb As New Text.StringBuilder
 
                         ' Cleared for each event so VariableExist sees only the globals plus
@@ -193,9 +193,9 @@ Public NotInheritable Class CodeComposer
                             End If
                         Next
 
-                        ' The event is registered before its body is generated, so a later
-                        ' page that starts with the same id is rejected.
-                        methodList.Add(eventName)
+                        ' The event is registered, under its procedure name, before its body is
+                        ' generated, so a later page that starts with the same id is rejected.
+                        methodList.Add(VBCodeSyntaxe.NormalizeMethodName(eventName))
 
                         sb.AppendLine(ProcessWayListToCode(wayList))
                         sbMethods.AppendLine(VBCodeSyntaxe.CreateProcedure(VBCodeSyntaxe.NormalizeMethodName(eventName), sb.ToString))
@@ -391,7 +391,7 @@ Public NotInheritable Class CodeComposer
 
             ' CInt rounds to even, so units of 0.4 or 0.5 give 0 and are rejected, while 0.6
             ' gives 1 and is accepted.
-            If units.Length = 0 OrElse Not IsNumeric(units) OrElse CInt(units) = 0 Then
+            If units.Length = 0 OrElse Not IsNumeric(units) OrElse CInt(units) <= 0 Then
                 unitsCount += 1
                 debugList.AddError(String.Format("The Units in the '{0}' shape must be a value greater than one.", DirectCast(shape, Visio.IVShape).NameU), pageName)
             End If
@@ -427,7 +427,7 @@ Public NotInheritable Class CodeComposer
             id = .Item("id")
 
             If id.Length > 0 Then
-                If Not eventList.Contains(id) Then
+                If Not eventList.ContainsInsensitive(id) Then
                     eventList.Add(id)
                 Else
                     debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' EventId that already exists in the event list.", DirectCast(shape, Visio.IVShape).NameU, id), pageName)
@@ -740,6 +740,9 @@ Public NotInheritable Class CodeComposer
                 needSeed = True
                 reqArgs = 3
                 expr = String.Format("Random.Tria({0}, {1}, {2}, {3})", arg1, arg2, arg3, arg4)
+            Case Else
+                errosFound += 1
+                debugList.AddError(String.Format("You must specify a valid operator in the '{0}' shape.", DirectCast(shape, Visio.IVShape).NameU), pageName)
         End Select
 
         Dim argCount As Integer = 0

@@ -180,6 +180,8 @@ Friend NotInheritable Class DocumentAnalyser
         Dim NameList() As String = dp.ShapesAllowed.Filter(BlockTypeEnum.Decision).GetNames
 
         For Each dShape As Visio.Shape In dp.ActiveConnectedList.Filter(NameList)
+            ' Each decision shape is checked on its own.
+            GetOut = False
             Dim CList As ConnectionList
             ' Only the outgoing connections of this decision shape.
             CList = dp.ActiveConnections.Filter(dShape, ConnectionList.TypeEnum.From)

@@ -225,9 +225,9 @@ Public NotInheritable Class DocumentProcessor
                         mi.Invoke(Nothing, Nothing)
                     Catch ex As Exception
                         ' Invoke wraps exceptions thrown inside Main, so the inner message is
-                        ' the script's own. That message is recorded as a warning.
+                        ' the script's own. That message is recorded as an error: the run failed.
                         If Not (ex.InnerException Is Nothing) Then
-                            AddScriptError(ex.InnerException.Message, "Script", True)
+                            AddScriptError(ex.InnerException.Message, "Script")
                         Else
                             AddScriptError(ex.Message)
                         End If
@@ -253,8 +253,9 @@ Public NotInheritable Class DocumentProcessor
 
         If File.Exists(fileName) Then
             ' The file is read as ASCII, so non-ASCII characters become '?'.
-            Dim cs As New StreamReader(fileName, System.Text.Encoding.ASCII)
-            ExecuteScript(cs.ReadToEnd)
+            Using cs As New StreamReader(fileName, System.Text.Encoding.ASCII)
+                ExecuteScript(cs.ReadToEnd)
+            End Using
 
         Else
             AddScriptError(String.Format("Could not find the file '{0}'", fileName))

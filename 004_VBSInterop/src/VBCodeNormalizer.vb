@@ -28,11 +28,13 @@ Public Class VBCodeNormalizer
             Dim command As String = Me.GetCommandName(line)
 
             If command IsNot Nothing Then
-                If declsBeginTerms.ContainsInsensitive(command) Then
+                ' A single-line If has its statement after Then, so it opens no block. A Next or
+                ' Loop closes its block whatever follows it.
+                If declsBeginTerms.ContainsInsensitive(command) AndAlso Not (String.Compare(command, "If", True) = 0 AndAlso Not aLine.EndsWith(" Then", StringComparison.OrdinalIgnoreCase)) Then
                     sbNormalized.AppendLine()
                     sbNormalized.AppendLine(VBCodeSyntaxe.Indent(aLine, indentLevel))
                     indentLevel += 1
-                ElseIf declsEndTerms.ContainsInsensitive(aLine) Then
+                ElseIf declsEndTerms.ContainsInsensitive(aLine) OrElse declsEndTerms.ContainsInsensitive(command) Then
                     indentLevel -= 1
                     sbNormalized.AppendLine(VBCodeSyntaxe.Indent(aLine, indentLevel))
                     sbNormalized.AppendLine()

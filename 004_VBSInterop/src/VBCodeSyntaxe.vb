@@ -69,9 +69,8 @@ Class VBCodeSyntaxe
     Public Shared Function DeclareVariable(ByVal name As String, ByVal visibility As VariableVisibilityEnum, ByVal type As String, Optional ByVal defaultValue As String = "") As String
         If IsNumeric(defaultValue) Then
             ' Whole numeric defaults lose their decimals, so "5.0" becomes "5" while "2.5" stays.
-            ' A whole value beyond Integer range makes CInt throw an OverflowException.
             Dim decValue As Decimal = CDec(defaultValue)
-            Dim intValue As Integer = CInt(Math.Truncate(decValue))
+            Dim intValue As Decimal = Math.Truncate(decValue)
 
             If decValue = intValue Then
                 defaultValue = intValue.ToString()
@@ -195,8 +194,8 @@ Class VBCodeSyntaxe
 
     ''' <summary>
     ''' Compares the shorter array with the end of the longer one, line by line after trimming. A
-    ''' pair where either line is blank is not compared. Equal lengths count as the true side being
-    ''' longer.
+    ''' pair where both lines are blank counts as the same. Equal lengths count as the true side
+    ''' being longer.
     ''' </summary>
     Private Shared Function SameArrayText(ByVal arrTrue As String(), ByVal arrFalse As String()) As Integer
         Dim result As Integer
@@ -222,11 +221,11 @@ Class VBCodeSyntaxe
                 Dim s1 As String = arr1(n + i).Trim
                 Dim s2 As String = arr2(i).Trim
 
-                If s1.Trim.Length > 0 AndAlso s2.Trim.Length > 0 Then
+                If s1.Trim.Length > 0 OrElse s2.Trim.Length > 0 Then
                     If s1 <> s2 Then
                         result = -1 'end exploration
-                        MsgBox(Join(arr1, vbCrLf) & " : " & arr1.Length)
-                        MsgBox(Join(arr2, vbCrLf) & " : " & arr2.Length)
+                        Diagnostics.Debug.WriteLine(Join(arr1, vbCrLf) & " : " & arr1.Length)
+                        Diagnostics.Debug.WriteLine(Join(arr2, vbCrLf) & " : " & arr2.Length)
                         Exit For
                     End If
                 End If
@@ -240,7 +239,8 @@ Class VBCodeSyntaxe
     End Function
 
     ''' <summary>
-    ''' Drops only zero-length entries; lines holding only whitespace are kept.
+    ''' Drops only zero-length entries; lines holding only whitespace are kept. With none left the
+    ''' array is empty.
     ''' </summary>
     Private Shared Function RemoveEmptyLine(ByVal arr As String()) As String()
         Dim lst As New List(Of String)
@@ -253,7 +253,7 @@ Class VBCodeSyntaxe
         If lst.Count > 0 Then
             Return lst.ToArray
         Else
-            Return Nothing
+            Return New String() {}
         End If
     End Function
 
