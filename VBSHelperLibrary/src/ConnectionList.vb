@@ -134,7 +134,6 @@ Public NotInheritable Class ConnectionList
     ''' <remarks></remarks>
     Public Function Filter(ByVal fromShape As Shape, ByVal toShape As Shape) As Shape()
         Dim shapeAtual As Shape = fromShape
-        Dim shapeIgnorado As Shape = Nothing
         Dim list As New List(Of Shape)
 
         ' Follows the single outgoing connection of each shape. The result includes fromShape and
@@ -144,10 +143,6 @@ Public NotInheritable Class ConnectionList
         While Not shapeAtual Is toShape AndAlso Not list.Contains(shapeAtual)
             list.Add(shapeAtual)
             shapeAtual = FindConnection(shapeAtual).To
-
-            If shapeIgnorado Is Nothing Then
-                shapeIgnorado = shapeAtual
-            End If
         End While
 
         Return list.ToArray
@@ -300,18 +295,18 @@ Public NotInheritable Class ConnectionList
     ''' Retorna uma objeto do tipo WayList contendo todos os NormalWay e DecideWay que 
     ''' serão usados para desenhas o fluxograma.
     ''' </summary>
-    ''' <param name="firtShapeName"></param>
+    ''' <param name="firstShapeName"></param>
     ''' <param name="decideShapesNames"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetWayList(ByVal firtShapeName As String, ByVal decideShapesNames As String(), ByVal trueArrow As String) As WayList
+    Public Function GetWayList(ByVal firstShapeName As String, ByVal decideShapesNames As String(), ByVal trueArrow As String) As WayList
         Dim currentConnection As Connection
         Dim list As New WayList
         Dim walked As New List(Of Shape)
 
         ' Verifica se há conexão entre os dois shapes principais.
-        currentConnection = FindFirstConnection(firtShapeName)
-        ' The walk starts at the first connection whose From shape has the type firtShapeName. If
+        currentConnection = FindFirstConnection(firstShapeName)
+        ' The walk starts at the first connection whose From shape has the type firstShapeName. If
         ' none exists, the returned WayList is empty.
         If currentConnection IsNot Nothing Then
             ' Adiciona a condição de verificação do DO.
@@ -377,7 +372,6 @@ Public NotInheritable Class ConnectionList
 
             ' Se for a setinha de SIM, então 
             ' insere no TrueSide, senão é FalseSide.
-            sideList = Nothing
             If connectionType = trueArrow.ToUpper Then
                 sideList = returnValue.TrueSide
             Else
@@ -422,10 +416,8 @@ Public NotInheritable Class ConnectionList
                 If connectionLatest IsNot Nothing Then
                     ' The From of the next connection is the shape just added. A nested decide
                     ' therefore appears first as a NormalWay and then as its own DecideWay.
-                    Dim x As Boolean = IsDecideBlock(connectionLatest.From, decideShapesNames)
-
                     ' Caso o shape seja um DECIDE
-                    If x Then
+                    If IsDecideBlock(connectionLatest.From, decideShapesNames) Then
                         ' One recursion level per nested decide, never one being built. The
                         ' nested DecideWay takes over the rest of this path.
                         sideList.Add(DecideWayHelper(connectionLatest.From, decideShapesNames, trueArrow))

@@ -4,9 +4,6 @@ Public NotInheritable Class ShapeContainer
 
 #Region "Member"
 
-	Private propConnected As ShapeList = Nothing
-	Private propDisconnected As ShapeList = Nothing
-	Private propStarters As ShapeList = Nothing
 	Private _connected As New List(Of Connection)
 	Private _disconnected As New List(Of Visio.Shape)
 	Private _connections As New ConnectionList(_connected)
@@ -95,7 +92,6 @@ Public NotInheritable Class ShapeContainer
 	''' </summary>
 	Public Function PropertyCount(ByVal shape As Visio.Shape) As Integer
 		Dim section As Int16 = CShort(Visio.VisSectionIndices.visSectionProp)
-		Dim row As Int16 = CShort(Visio.VisRowIndices.visRowFirst)
 		Return shape.RowCount(section)
 	End Function
 

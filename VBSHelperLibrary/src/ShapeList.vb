@@ -83,7 +83,6 @@ Public NotInheritable Class ShapeList
 	''' </summary>
 	Public Shared Function PropertiesCount(ByVal shape As Visio.Shape) As Integer
 		Dim section As Int16 = CShort(Visio.VisSectionIndices.visSectionProp)
-		Dim row As Int16 = CShort(Visio.VisRowIndices.visRowFirst)
 		Return shape.RowCount(section)
 	End Function
 
@@ -156,8 +155,7 @@ Public NotInheritable Class ShapeList
 	Default Public ReadOnly Property Item(ByVal index As Integer) As Visio.Shape
 		Get
 			Dim value As Visio.Shape = Nothing
-			Dim inRange As Boolean = If((index >= 0 AndAlso index < _list.Count), True, False)
-			If inRange Then value = _list(index)
+			If index >= 0 AndAlso index < _list.Count Then value = _list(index)
 			Return value
 		End Get
 	End Property
@@ -167,10 +165,10 @@ Public NotInheritable Class ShapeList
 	''' </summary>
 	Default Public ReadOnly Property Item(ByVal name As String) As Visio.Shape
 		Get
-			Dim select1 = From t In _list Where t.NameU = name _
+			Dim found = From t In _list Where t.NameU = name _
 					Select t
 			Dim value As Visio.Shape = Nothing
-			If select1.Count > 0 Then value = select1.First
+			If found.Count > 0 Then value = found.First
 
 			Return value
 		End Get
