@@ -22,12 +22,12 @@ Public Class FutureEvents
     ''' Adds an event and records it in History, where it stays after it is removed.
     ''' </summary>
     Public Sub Insert(ByVal eventName As String, ByVal executeAt As Double)
-        Dim event1 As [Event] = Nothing
+        Dim futureEvent As [Event] = Nothing
         ' IDs start at 1 and are never reused, so each History key is unique.
         _nextID = _nextID + 1
 
-        event1 = New [Event](_nextID, eventName, Math.Round(executeAt, BSFSimulation.DecimalDigits))
-        _history.Add(_nextID, event1)
+        futureEvent = New [Event](_nextID, eventName, Math.Round(executeAt, BSFSimulation.DecimalDigits))
+        _history.Add(_nextID, futureEvent)
 
         ' The queue holds the unrounded time, so ordering uses full precision while Event.Time
         ' shows the rounded value.
@@ -36,7 +36,7 @@ Public Class FutureEvents
     End Sub
 
     Public Function Remove() As [Event]
-        Dim event1 As [Event] = Nothing
+        Dim futureEvent As [Event] = Nothing
 
         If _futureEvents.Count > 0 Then
             Dim queueItem As QueueItem(Of Double, Double) = _futureEvents.Dequeue()
@@ -45,14 +45,14 @@ Public Class FutureEvents
             ' pending or executed.
             _history(CInt(queueItem.Value)).Executed = True
 
-            event1 = _history(CInt(queueItem.Value))
+            futureEvent = _history(CInt(queueItem.Value))
 
         Else
             ' An empty calendar throws here instead of returning Nothing.
             Throw New Exception("You are trying to remove a queue that is already empty. The queue 'FutureEvents' is empty.")
         End If
 
-        Return event1
+        Return futureEvent
     End Function
 
     Public Function Size() As Integer

@@ -56,7 +56,7 @@ Public Class GeneralPriorityQueue(Of K As IComparable(Of K), V)
     End Sub
     ''' <summary>Saca el proximo elemento de la cola </summary> <returns>Queue proximo elemento de la cola</returns>
     Public Function Dequeue() As QueueItem(Of K, V)
-        Dim next1 As QueueItem(Of K, V) = Nothing
+        Dim nextItem As QueueItem(Of K, V) = Nothing
 
         If _list.Count > 0 Then
             Dim key As K = _list.Keys(0)
@@ -64,8 +64,7 @@ Public Class GeneralPriorityQueue(Of K As IComparable(Of K), V)
             If _list(key).Count > 0 Then
 
                 Dim index As Integer = 0
-                Dim aux As V = Nothing
-                Dim val As V = aux
+                Dim val As V = Nothing
 
                 If _type = QueueTypeEnum.LIFO Then
                     index = _list(key).Count - 1
@@ -73,7 +72,7 @@ Public Class GeneralPriorityQueue(Of K As IComparable(Of K), V)
 
                 val = _list(key)(index)
 
-                next1 = New QueueItem(Of K, V)(key, val)
+                nextItem = New QueueItem(Of K, V)(key, val)
                 _list(key).Remove(val)
                 _count = _count - 1
                 ' An emptied bucket is dropped, so Keys(0) is always a key that still has values.
@@ -81,13 +80,13 @@ Public Class GeneralPriorityQueue(Of K As IComparable(Of K), V)
                     _list.Remove(key)
                 End If
                 ' The event is raised after the count changes, so handlers see the new Count.
-                RaiseEvent OnDequeue(next1)
+                RaiseEvent OnDequeue(nextItem)
             End If
 
         End If
 
         ' Returns Nothing when the queue is empty.
-        Return next1
+        Return nextItem
     End Function
 
 #End Region

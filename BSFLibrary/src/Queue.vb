@@ -36,18 +36,18 @@ Public Class Queue
     End Sub
     ''' <summary>Saca el proximo elemento de la cola </summary> <returns>Queue proximo elemento de la cola</returns>
     Public Function Dequeue(ByVal time As Double) As QueueItem(Of Double, QueueItem(Of Double, Double))
-        Dim next1 As QueueItem(Of Double, QueueItem(Of Double, Double)) = Nothing
+        Dim nextItem As QueueItem(Of Double, QueueItem(Of Double, Double)) = Nothing
         If _priorityQueue.Count > 0 Then
-            next1 = _priorityQueue.Dequeue()
-            If Not next1 Is Nothing Then
+            nextItem = _priorityQueue.Dequeue()
+            If Not nextItem Is Nothing Then
                 ' Stay is removal time minus stored arrival time. For example, an item that
                 ' arrives at 2.5 and is removed at 4.0 adds 1.5.
-                _waitingTime = _waitingTime + (time - next1.Value.Value)
+                _waitingTime = _waitingTime + (time - nextItem.Value.Value)
             End If
 
         End If
 
-        Return next1
+        Return nextItem
     End Function
 
     ''' <summary>
@@ -186,13 +186,13 @@ Public Class QueueList
     End Sub
 
     Public Function Remove(ByVal name As String, ByVal time As Double) As QueueItem(Of Double, QueueItem(Of Double, Double))
-        Dim next1 As QueueItem(Of Double, QueueItem(Of Double, Double)) = Nothing
+        Dim nextItem As QueueItem(Of Double, QueueItem(Of Double, Double)) = Nothing
         name = name.ToLower
 
         If _dictionary.ContainsKey(name) Then
             time = Math.Round(time, BSFSimulation.DecimalDigits)
-            next1 = _dictionary(name).Dequeue(time)
-            If next1 Is Nothing Then
+            nextItem = _dictionary(name).Dequeue(time)
+            If nextItem Is Nothing Then
                 ' Queue.Dequeue returns Nothing when the queue is empty, and that becomes an
                 ' exception here.
                 Throw New Exception(String.Format("You are trying to remove a queue that is already empty. The queue '{0}' is empty.", name))
@@ -201,7 +201,7 @@ Public Class QueueList
             Throw New Exception(String.Format("There is no queue named '{0}'.", name))
         End If
 
-        Return next1
+        Return nextItem
     End Function
 
     Public Function Size(ByVal name As String) As Integer
@@ -220,11 +220,11 @@ Public Class QueueList
     Default Public ReadOnly Property Item(ByVal name As String) As Queue
         Get
             name = name.ToLower
-            Dim queue1 As Queue = Nothing
+            Dim found As Queue = Nothing
             If _dictionary.ContainsKey(name) Then
-                queue1 = _dictionary(name)
+                found = _dictionary(name)
             End If
-            Return queue1
+            Return found
         End Get
     End Property
 

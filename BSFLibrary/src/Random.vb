@@ -17,14 +17,14 @@ Public NotInheritable Class Random
         ' seed is passed ByRef so the caller's variable carries the stream, and the same starting
         ' seed repeats the same sequence.
         seed = CInt(Temp)
-        Unif = CDec((a + (b - a) * Temp / Modulus))
+        Unif = CDec(a + (b - a) * Temp / Modulus)
     End Function
 
     Public Shared Function Expo(ByVal lambda As Double, ByRef seed As Integer) As Decimal
         If lambda <> 0 Then
             ' Inverse transform: -ln(1 - U) * lambda, so lambda acts as the mean. For example,
             ' lambda 2 and U 0.5 give about 1.386.
-            Expo = CDec((-Math.Log(CDbl(Decimal.Subtract(Decimal.One, Unif(0, 1, seed)))) / (1 / lambda)))
+            Expo = CDec(-Math.Log(CDbl(1 - Unif(0, 1, seed))) / (1 / lambda))
         Else
             Throw New Exception("The Lambda must be a number different of zero.")
         End If
@@ -38,8 +38,8 @@ Public NotInheritable Class Random
             U1 = CDbl(Unif(0, 1, seed))
             U2 = CDbl(Unif(0, 1, seed))
         Loop Until U1 > 0
-        Dim StdNorm As Double = Math.Sqrt(-2 * Math.Log(U1)) * Math.Cos(6.2831853071795862 * U2)
-        Norm = CDec((mean + std * StdNorm))
+        Dim StdNorm As Double = Math.Sqrt(-2 * Math.Log(U1)) * Math.Cos(2 * Math.PI * U2)
+        Norm = CDec(mean + std * StdNorm)
     End Function
 
     Public Shared Function Pois(ByVal lambda As Double, ByRef seed As Integer) As Decimal
@@ -68,9 +68,9 @@ Public NotInheritable Class Random
         ' 5, 10 with U 0.5 give 5.
         Dim F As Double = (Modus - Minimum) / C
         If U <= F Then
-            Tria = CDec((Minimum + Math.Pow(U * F, 0.5) * C))
+            Tria = CDec(Minimum + Math.Pow(U * F, 0.5) * C)
         Else
-            Tria = CDec((Maximum - Math.Pow((1 - U) * (1 - F), 0.5) * C))
+            Tria = CDec(Maximum - Math.Pow((1 - U) * (1 - F), 0.5) * C)
         End If
     End Function
 End Class

@@ -34,18 +34,18 @@ Public Class Resource
     End Sub
     ''' <summary>Saca el proximo elemento de la cola </summary> <returns>Queue proximo elemento de la cola</returns>
     Public Function Dequeue(ByVal time As Double) As QueueItem(Of Double, Double)
-        Dim next1 As QueueItem(Of Double, Double) = Nothing
+        Dim nextItem As QueueItem(Of Double, Double) = Nothing
         If _priorityQueue.Count > 0 Then
-            next1 = _priorityQueue.Dequeue()
-            If Not next1 Is Nothing Then
+            nextItem = _priorityQueue.Dequeue()
+            If Not nextItem Is Nothing Then
                 ' Stay is removal time minus stored arrival time. For example, arrival 1.0 and
                 ' removal 3.5 add 2.5.
-                _waitingTime = _waitingTime + (time - next1.Value)
+                _waitingTime = _waitingTime + (time - nextItem.Value)
             End If
 
         End If
 
-        Return next1
+        Return nextItem
     End Function
 
 
@@ -143,21 +143,21 @@ Public Class ResourceList
     End Sub
 
     Public Function Remove(ByVal name As String, ByVal time As Double) As QueueItem(Of Double, Double)
-        Dim next1 As QueueItem(Of Double, Double) = Nothing
+        Dim nextItem As QueueItem(Of Double, Double) = Nothing
         name = name.ToLower
         If _dictionary.ContainsKey(name) Then
             time = Math.Round(time, BSFSimulation.DecimalDigits)
-            next1 = _dictionary(name).Dequeue(time)
+            nextItem = _dictionary(name).Dequeue(time)
             ' Resource.Dequeue returns Nothing when it is empty, and that becomes an exception
             ' here.
-            If next1 Is Nothing Then
+            If nextItem Is Nothing Then
                 Throw New Exception(String.Format("You are trying to remove a resource that is already empty. The '{0}' is empty.", name))
             End If
         Else
             Throw New Exception(String.Format("There is no resource named '{0}'.", name))
         End If
 
-        Return next1
+        Return nextItem
     End Function
 
     Public Function Size(ByVal name As String) As Integer
@@ -176,11 +176,11 @@ Public Class ResourceList
     Default Public ReadOnly Property Item(ByVal name As String) As Resource
         Get
             name = name.ToLower
-            Dim resource1 As Resource = Nothing
+            Dim found As Resource = Nothing
             If _dictionary.ContainsKey(name) Then
-                resource1 = _dictionary(name)
+                found = _dictionary(name)
             End If
-            Return resource1
+            Return found
         End Get
     End Property
 

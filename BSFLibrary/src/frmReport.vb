@@ -45,7 +45,7 @@ Public Class frmReport
         Next
         sb.AppendLine(header)
 
-        For Each R As DataGridViewRow In CType(grid.Rows, DataGridViewRowCollection)
+        For Each R As DataGridViewRow In grid.Rows
             row = Nothing
             For Each C As DataGridViewCell In R.Cells
                 If row IsNot Nothing Then
@@ -85,7 +85,7 @@ Public Class frmReport
                     writer = New System.IO.StreamWriter(.FileName)
                     writer.AutoFlush = False
                     ' Tab index 0 is Statistics; any other tab exports the history grid.
-                    writer.Write(GridToCSV(IIf(TabControl1.SelectedIndex = 0, grdStatistics, grdHistory)))
+                    writer.Write(GridToCSV(If(TabControl1.SelectedIndex = 0, grdStatistics, grdHistory)))
                     writer.Flush()
                     writer.Close()
                     MsgBox("File successfully exported.", MsgBoxStyle.Information)
