@@ -3,7 +3,7 @@ Imports Visio = Microsoft.Office.Interop.Visio
 
 ''' <summary>
 ''' Turns the pages held by a DocumentProcessor into one script module. All the work runs in the
-''' constructor, so Text and haveErrors can be read as soon as the object exists.
+''' constructor, so Text and HaveErrors can be read as soon as the object exists.
 ''' </summary>
 Public NotInheritable Class CodeComposer
 
@@ -16,7 +16,7 @@ Public NotInheritable Class CodeComposer
     Private pageName As String = Nothing
     ''' <summary>
     ''' The debug list is shared with the DocumentProcessor, so this count is the baseline that
-    ''' haveErrors compares against.
+    ''' HaveErrors compares against.
     ''' </summary>
     Private errosBefore As Integer = 0
     Private debugList As DebugList = Nothing
@@ -78,20 +78,20 @@ Public NotInheritable Class CodeComposer
         For i As Integer = 0 To dp.Containers.Length - 1
 
             With dp.Containers(i)
-                Dim typeSearch As String = IIf(i = 0, "MAIN", "EVENT").ToString
+                Dim typeSearch As String = If(i = 0, "MAIN", "EVENT")
                 Dim wayList As WayList = .Connections.GetWayList(typeSearch, decisions, "ARROW (T)")
                 pageName = .Name
                 ' A page with no ways, a first way that is not a NormalWay, or no start shape
-                ' gets only a warning. It adds no error and does not change haveErrors.
+                ' gets only a warning. It adds no error and does not change HaveErrors.
                 If wayList.Count > 0 AndAlso TypeOf (wayList(0)) Is NormalWay Then
                     Dim firstBlock As NormalWay = CType(wayList(0), NormalWay)
                     If firstBlock.Shape IsNot Nothing Then
                         CreateMethod(i > 0, wayList, .Disconnected)
                     Else
-                        AddErrorInvalidStarOrEmptyPage()
+                        AddErrorInvalidStartOrEmptyPage()
                     End If
                 Else
-                    AddErrorInvalidStarOrEmptyPage()
+                    AddErrorInvalidStartOrEmptyPage()
                 End If
             End With
 
@@ -147,7 +147,7 @@ Public NotInheritable Class CodeComposer
         For i As Integer = 1 To dp.Containers.Length - 1
             With dp.Containers(i)
                 If .Starters.Count > 0 AndAlso _
-                    String.Compare(DirectCast(.Starters(0), Visio.IVShape).Cells("Prop.id").ResultStr(0), name, True) = 0 Then
+                    String.Compare(.Starters(0).Cells("Prop.id").ResultStr(0), name, True) = 0 Then
                     isModeled = True
                     Exit For
                 End If
@@ -183,8 +183,8 @@ Public NotInheritable Class CodeComposer
                         varLocalList.Clear()
                         For Each shp As Visio.Shape In variables.Filter("DECLARE GVAR")
                             'Works like Dim
-                            Dim id As String = DirectCast(shp, Visio.IVShape).Cells("Prop.id").ResultStr(0).Trim
-                            Dim value As String = DirectCast(shp, Visio.IVShape).Cells("Prop.value").ResultStr(0).Trim
+                            Dim id As String = shp.Cells("Prop.id").ResultStr(0).Trim
+                            Dim value As String = shp.Cells("Prop.value").ResultStr(0).Trim
                             If id.Length > 0 Then
                                 varLocalList.Add(id)
                                 ' Page-local variables are always declared as Double, whatever
@@ -242,8 +242,6 @@ Public NotInheritable Class CodeComposer
                 decideCount += 1
                 Dim decideText As String = DealWithShape(w.DecideParent)
                 Dim trueCondition, falseCondition As String
-                trueCondition = Nothing
-                falseCondition = Nothing
 
                 ' In a loop way, the body runs inside a While on the decision text. The branch
                 ' from GetLoopBody(True) is emitted once, after the loop.
@@ -315,13 +313,13 @@ Public NotInheritable Class CodeComposer
         sbVariables.AppendLine(VBCodeSyntaxe.DeclareVariable(name, VBCodeSyntaxe.VariableVisibilityEnum.Private, type, ""))
         ' An empty value declares the variable without initialising it.
         If value.Trim.Length > 0 Then
-            Dim gtemp, floor As Double
+            Dim number, floor As Double
             If IsNumeric(value) Then
-                gtemp = CDbl(value)
-                floor = Fix(gtemp)
+                number = CDbl(value)
+                floor = Fix(number)
                 ' A whole number loses its decimals, so 4.00 is written as 4. Text that is not
                 ' numeric is written unchanged as the right-hand side.
-                If gtemp = floor Then value = floor.ToString()
+                If number = floor Then value = floor.ToString()
             End If
             ' Commas become periods so the decimal separator in the script is a period, for
             ' example 2,5 is written as 2.5.
@@ -364,7 +362,7 @@ Public NotInheritable Class CodeComposer
                     queueList.Add(id)
                     sbObjects.AppendLine(String.Format("Simulation.Queues.Initialize(""{0}"")", id))
                 Else
-                    debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' QueueId that already exists in the queues list.", DirectCast(shape, Visio.IVShape).NameU, id), pageName)
+                    debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' QueueId that already exists in the queues list.", shape.NameU, id), pageName)
                 End If
             Else
                 AddErrorInvalidQueueName(shape)
@@ -393,7 +391,7 @@ Public NotInheritable Class CodeComposer
             ' gives 1 and is accepted.
             If units.Length = 0 OrElse Not IsNumeric(units) OrElse CInt(units) <= 0 Then
                 unitsCount += 1
-                debugList.AddError(String.Format("The Units in the '{0}' shape must be a value greater than one.", DirectCast(shape, Visio.IVShape).NameU), pageName)
+                debugList.AddError(String.Format("The Units in the '{0}' shape must be a value greater than one.", shape.NameU), pageName)
             End If
 
             If unitsCount = 0 Then
@@ -409,7 +407,7 @@ Public NotInheritable Class CodeComposer
                         AddErrorVariableAlreadyExist(shape, id)
                     End If
                 Else
-                    debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' ResourceId that already exists in the resources list.", DirectCast(shape, Visio.IVShape).NameU, id), pageName)
+                    debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' ResourceId that already exists in the resources list.", shape.NameU, id), pageName)
                 End If
             End If
         End With
@@ -430,7 +428,7 @@ Public NotInheritable Class CodeComposer
                 If Not eventList.ContainsInsensitive(id) Then
                     eventList.Add(id)
                 Else
-                    debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' EventId that already exists in the event list.", DirectCast(shape, Visio.IVShape).NameU, id), pageName)
+                    debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' EventId that already exists in the event list.", shape.NameU, id), pageName)
                 End If
             Else
                 AddErrorInvalidEventName(shape)
@@ -487,22 +485,22 @@ Public NotInheritable Class CodeComposer
         identifyShape = shape
 
         sb.AppendLine(VBCodeSyntaxe.Assign("ExecuteEvent", "Simulation.FutureEvents.Remove()"))
-        sb.AppendLine(String.Format("{0} = ExecuteEvent.Name", DirectCast(shape, Visio.IVShape).Cells("Prop.id").ResultStr(0)))
-        sb.AppendLine(String.Format("{0} = ExecuteEvent.Time", DirectCast(shape, Visio.IVShape).Cells("Prop.time").ResultStr(0)))
+        sb.AppendLine(String.Format("{0} = ExecuteEvent.Name", shape.Cells("Prop.id").ResultStr(0)))
+        sb.AppendLine(String.Format("{0} = ExecuteEvent.Time", shape.Cells("Prop.time").ResultStr(0)))
 
         Return sb.ToString
     End Function
 
     Private Function ExecuteEvent() As String
         Dim sb As New Text.StringBuilder
-        Dim evnTextName As String = Nothing
+        Dim eventVariable As String = Nothing
 
         ' Without an earlier Identify shape, the dispatcher tests a variable literally named
         ' EventName.
         If Not identifyShape Is Nothing Then
-            evnTextName = DirectCast(identifyShape, Visio.IVShape).Cells("Prop.id").ResultStr(0)
+            eventVariable = identifyShape.Cells("Prop.id").ResultStr(0)
         Else
-            evnTextName = "EventName"
+            eventVariable = "EventName"
         End If
 
         ' With events A, B and C this gives If x = "A" Then Call A, then ElseIf x = "B" Then
@@ -510,9 +508,9 @@ Public NotInheritable Class CodeComposer
         ' and with none it returns an empty string.
         For i As Integer = 0 To eventList.Count - 1
             If i = 0 Then
-                sb.AppendLine(String.Format("If {0} = ""{1}"" Then", evnTextName, eventList(i)))
+                sb.AppendLine(String.Format("If {0} = ""{1}"" Then", eventVariable, eventList(i)))
             ElseIf i < eventList.Count - 1 Then
-                sb.AppendLine(String.Format("ElseIf {0} = ""{1}"" Then", evnTextName, eventList(i)))
+                sb.AppendLine(String.Format("ElseIf {0} = ""{1}"" Then", eventVariable, eventList(i)))
             Else
                 sb.AppendLine("Else")
             End If
@@ -742,7 +740,7 @@ Public NotInheritable Class CodeComposer
                 expr = String.Format("Random.Tria({0}, {1}, {2}, {3})", arg1, arg2, arg3, arg4)
             Case Else
                 errosFound += 1
-                debugList.AddError(String.Format("You must specify a valid operator in the '{0}' shape.", DirectCast(shape, Visio.IVShape).NameU), pageName)
+                debugList.AddError(String.Format("You must specify a valid operator in the '{0}' shape.", shape.NameU), pageName)
         End Select
 
         Dim argCount As Integer = 0
@@ -775,7 +773,7 @@ Public NotInheritable Class CodeComposer
                 ' This is reported as an error but does not increment errosFound, so the
                 ' assignment text is still produced. It matches only the exact text "0".
                 If argCount >= 2 AndAlso arg2 = "0" Then
-                    debugList.AddError(String.Format("In the '{0}' shape you are trying to divide a value by zero.", DirectCast(shape, Visio.IVShape).NameU), pageName)
+                    debugList.AddError(String.Format("In the '{0}' shape you are trying to divide a value by zero.", shape.NameU), pageName)
                 End If
         End Select
 
@@ -834,47 +832,47 @@ Public NotInheritable Class CodeComposer
     Private Sub AddErrorInvalidVariableNameOrInteger(ByVal shape As Visio.Shape, ByVal fieldName As String)
         ' Every message is tagged with the current pageName, so it must be set before the
         ' shapes of a page are validated.
-        debugList.AddError(String.Format("You must specify an integer value or a valid VariableId in the '{0}' shape for the {1}.", DirectCast(shape, Visio.IVShape).NameU, fieldName), pageName)
+        debugList.AddError(String.Format("You must specify an integer value or a valid VariableId in the '{0}' shape for the {1}.", shape.NameU, fieldName), pageName)
     End Sub
 
     Private Sub AddErrorInvalidVariableName(ByVal shape As Visio.Shape)
-        debugList.AddError(String.Format("You must specify a valid VariableId in the '{0}' shape.", DirectCast(shape, Visio.IVShape).NameU), pageName)
+        debugList.AddError(String.Format("You must specify a valid VariableId in the '{0}' shape.", shape.NameU), pageName)
     End Sub
 
     Private Sub AddErrorVariableNotExist(ByVal shape As Visio.Shape, ByVal name As String)
-        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' VariableId that doesn't exists in the variables list.", DirectCast(shape, Visio.IVShape).NameU, name), pageName)
+        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' VariableId that doesn't exists in the variables list.", shape.NameU, name), pageName)
     End Sub
 
     Private Sub AddErrorVariableAlreadyExist(ByVal shape As Visio.Shape, ByVal name As String)
-        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' VariableId that already exists in the variables list.", DirectCast(shape, Visio.IVShape).NameU, name), pageName)
+        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' VariableId that already exists in the variables list.", shape.NameU, name), pageName)
     End Sub
 
     Private Sub AddErrorInvalidResourceName(ByVal shape As Visio.Shape)
-        debugList.AddError(String.Format("You must specify a valid ResourceId in the '{0}' shape.", DirectCast(shape, Visio.IVShape).NameU), pageName)
+        debugList.AddError(String.Format("You must specify a valid ResourceId in the '{0}' shape.", shape.NameU), pageName)
     End Sub
 
     Private Sub AddErrorResourceNotExist(ByVal shape As Visio.Shape, ByVal name As String)
-        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' ResourceId that doesn't exists in the resources list.", DirectCast(shape, Visio.IVShape).NameU, name), pageName)
+        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' ResourceId that doesn't exists in the resources list.", shape.NameU, name), pageName)
     End Sub
 
     Private Sub AddErrorInvalidQueueName(ByVal shape As Visio.Shape)
-        debugList.AddError(String.Format("You must specify a valid QueueID in the '{0}' shape.", DirectCast(shape, Visio.IVShape).NameU), pageName)
+        debugList.AddError(String.Format("You must specify a valid QueueID in the '{0}' shape.", shape.NameU), pageName)
     End Sub
 
     Private Sub AddErrorQueueNotExist(ByVal shape As Visio.Shape, ByVal name As String)
-        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' QueueId that doesn't exists in the queues list.", DirectCast(shape, Visio.IVShape).NameU, name), pageName)
+        debugList.AddError(String.Format("In the '{0}' shape you are specifying a '{1}' QueueId that doesn't exists in the queues list.", shape.NameU, name), pageName)
     End Sub
 
     Private Sub AddErrorInvalidEventName(ByVal shape As Visio.Shape)
-        debugList.AddError(String.Format("You must specify the EventId in the '{0}' shape.", DirectCast(shape, Visio.IVShape).NameU), pageName)
+        debugList.AddError(String.Format("You must specify the EventId in the '{0}' shape.", shape.NameU), pageName)
     End Sub
 
     Private Sub AddErrorEventNotExist(ByVal shape As Visio.Shape, ByVal operation As String, ByVal name As String)
-        debugList.AddError(String.Format("In the '{0}' shape you are trying to {1} an event ('{2}') that doesn't exist in the event list.", DirectCast(shape, Visio.IVShape).NameU, operation, name), pageName)
+        debugList.AddError(String.Format("In the '{0}' shape you are trying to {1} an event ('{2}') that doesn't exist in the event list.", shape.NameU, operation, name), pageName)
     End Sub
 
-    Private Sub AddErrorInvalidStarOrEmptyPage()
-        ' This is a warning, not an error, so it does not affect haveErrors.
+    Private Sub AddErrorInvalidStartOrEmptyPage()
+        ' This is a warning, not an error, so it does not affect HaveErrors.
         debugList.AddWarning("The page don't have a legal start or is empty.", pageName)
     End Sub
 #End Region
@@ -889,7 +887,7 @@ Public NotInheritable Class CodeComposer
         End Get
     End Property
 
-    Public ReadOnly Property haveErrors() As Boolean
+    Public ReadOnly Property HaveErrors() As Boolean
         Get
             ' True only when this composer added errors after the baseline taken in the
             ' constructor. Warnings are not counted.

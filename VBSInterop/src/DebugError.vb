@@ -3,7 +3,7 @@
 ''' from, and that name may be Nothing.
 ''' </summary>
 Public NotInheritable Class DebugError
-    Dim _id As Integer = Nothing
+    Dim _id As Integer
     Dim _description As String
     Dim _isWarning As Boolean
     Dim _pageName As String = String.Empty

@@ -90,11 +90,11 @@ Public Class DebugList
     ''' Both enumerators walk the inner list, so adding or removing during a For Each throws
     ''' InvalidOperationException.
     ''' </summary>
-    Private Function System_Collections_Generic_IEnumerable_GetEnumerator() As System.Collections.Generic.IEnumerator(Of DebugError) Implements System.Collections.Generic.IEnumerable(Of DebugError).GetEnumerator
+    Private Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of DebugError) Implements System.Collections.Generic.IEnumerable(Of DebugError).GetEnumerator
         Return _list.GetEnumerator
     End Function
 
-    Private Function System_Collections_IEnumerable_GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
+    Private Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
         Return _list.GetEnumerator
     End Function
 End Class

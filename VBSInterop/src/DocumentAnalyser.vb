@@ -18,8 +18,8 @@ Friend NotInheritable Class DocumentAnalyser
     ''' application's ActiveDocument.
     ''' </summary>
     Friend Sub CheckPageCount()
-        Dim visioApp As Visio.IVApplication = dp.Application
-        Dim visioDoc As Visio.IVDocument = visioApp.ActiveDocument
+        Dim visioApp As Visio.Application = dp.Application
+        Dim visioDoc As Visio.Document = visioApp.ActiveDocument
 
         'There are less than two pages
         If visioDoc.Pages.Count < 2 Then
@@ -84,7 +84,6 @@ Friend NotInheritable Class DocumentAnalyser
             ' or event => event)
             ActivePageShape = dp.ActiveContainer.GetShapeType(dp.ActiveStarterList.Item(0))
 
-            PageMasterStart = Nothing
             ' Index 0 is the first page in Pages order. That page must start with MAIN, and
             ' every later page must start with EVENT.
             If dp.ActivePageNumber = 0 Then
@@ -107,19 +106,19 @@ Friend NotInheritable Class DocumentAnalyser
         ' These are shapes whose rule is Connected but that are found among the disconnected
         ' ones. All of them go into one error, joined by commas.
         Dim NameList() As String = dp.ShapesAllowed.Filter(ConnectWayEnum.Connected).GetNames
-        Dim IO As ShapeList = dp.ActiveDisconnectedList.Filter(NameList)
+        Dim found As ShapeList = dp.ActiveDisconnectedList.Filter(NameList)
 
-        If IO.Count > 0 Then
-            dp.DebugList.AddError(String.Format("The '{0}' shapes must be connected to other shapes.", String.Join(",", IO.GetNames)), dp.ActivePageObject.Name)
+        If found.Count > 0 Then
+            dp.DebugList.AddError(String.Format("The '{0}' shapes must be connected to other shapes.", String.Join(",", found.GetNames)), dp.ActivePageObject.Name)
         End If
     End Sub
 
     Friend Sub EnsureDisconnectedShapes()
         Dim NameList() As String = dp.ShapesAllowed.Filter(ConnectWayEnum.Disconnect).GetNames
-        Dim IO As ShapeList = dp.ActiveConnectedList.Filter(NameList)
+        Dim found As ShapeList = dp.ActiveConnectedList.Filter(NameList)
 
-        If IO.Count > 0 Then
-            dp.DebugList.AddError(String.Format("The '{0}' shapes must be disconnected from other shapes.", String.Join(",", IO.GetNames)), dp.ActivePageObject.Name)
+        If found.Count > 0 Then
+            dp.DebugList.AddError(String.Format("The '{0}' shapes must be disconnected from other shapes.", String.Join(",", found.GetNames)), dp.ActivePageObject.Name)
         End If
     End Sub
 
@@ -127,10 +126,10 @@ Friend NotInheritable Class DocumentAnalyser
         Dim NameCandidate() As String = dp.ShapesAllowed.Filter(BlockTypeEnum.Declarator).GetNames
         ' DECLARE GVAR is left out, so it may be placed on any page. The other declarators are
         ' reported anywhere past page 0.
-        Dim IO As ShapeList = dp.ActiveDisconnectedList.Filter(NameCandidate).Exclude("DECLARE GVAR")
+        Dim found As ShapeList = dp.ActiveDisconnectedList.Filter(NameCandidate).Exclude("DECLARE GVAR")
 
-        If (dp.ActivePageNumber > 0) AndAlso (IO.Count > 0) Then
-            dp.DebugList.AddError(String.Format("The '{0}' shapes must be placed in the first page.", String.Join(",", IO.GetNames)), dp.ActivePageObject.Name)
+        If (dp.ActivePageNumber > 0) AndAlso (found.Count > 0) Then
+            dp.DebugList.AddError(String.Format("The '{0}' shapes must be placed in the first page.", String.Join(",", found.GetNames)), dp.ActivePageObject.Name)
         End If
     End Sub
 
@@ -165,10 +164,10 @@ Friend NotInheritable Class DocumentAnalyser
         Dim NameCandidate() As String = dp.ShapesAllowed.GetNames
         ' These are shapes on the page, connected or not, whose name is not in ShapesAllowed.
         ' They are added as a warning, so they never appear in Errors.
-        Dim IO As ShapeList = dp.ActiveConnectedList.Exclude(NameCandidate).Join(dp.ActiveDisconnectedList.Exclude(NameCandidate))
+        Dim found As ShapeList = dp.ActiveConnectedList.Exclude(NameCandidate).Join(dp.ActiveDisconnectedList.Exclude(NameCandidate))
 
-        If IO.Count > 0 Then
-            dp.DebugList.AddWarning(String.Format("The '{0}' shapes  don't belong to the BSF stencils.", String.Join(",", IO.GetNames)), dp.ActivePageObject.Name)
+        If found.Count > 0 Then
+            dp.DebugList.AddWarning(String.Format("The '{0}' shapes  don't belong to the BSF stencils.", String.Join(",", found.GetNames)), dp.ActivePageObject.Name)
         End If
     End Sub
 
@@ -221,7 +220,6 @@ Friend NotInheritable Class DocumentAnalyser
 
                 ' Flags a branch that ends nowhere, or two branches that reach the same shape.
                 If GetOut Then
-                    GetOut = True
                     ' some infinite loop
                     dp.DebugList.AddError("In the decision shapes you must connect distinct shapes, avoiding infinite loop conditions.", dp.ActivePageObject.Name)
                 End If

@@ -217,16 +217,16 @@ Public NotInheritable Class DocumentProcessor
             ' returns Nothing.
             Dim ty As Type = cr.CompiledAssembly.[GetType]("Module1")
 
-            If Not (ty Is Nothing) Then
+            If ty IsNot Nothing Then
                 Dim mi As System.Reflection.MethodInfo = ty.GetMethod("Main")
 
-                If Not (mi Is Nothing) Then
+                If mi IsNot Nothing Then
                     Try
                         mi.Invoke(Nothing, Nothing)
                     Catch ex As Exception
                         ' Invoke wraps exceptions thrown inside Main, so the inner message is
                         ' the script's own. That message is recorded as an error: the run failed.
-                        If Not (ex.InnerException Is Nothing) Then
+                        If ex.InnerException IsNot Nothing Then
                             AddScriptError(ex.InnerException.Message, "Script")
                         Else
                             AddScriptError(ex.Message)

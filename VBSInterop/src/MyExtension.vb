@@ -31,11 +31,9 @@ Public Class Scripting
         Select Case Language
             Case LanguagesEnum.VB
                 Provider = New Microsoft.VisualBasic.VBCodeProvider
-                Exit Select
 
             Case LanguagesEnum.CSharp
                 Provider = New Microsoft.CSharp.CSharpCodeProvider
-                Exit Select
         End Select
 
         Return CompileScript(Source, Provider, References)

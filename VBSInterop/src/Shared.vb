@@ -11,6 +11,6 @@ Public Enum BlockTypeEnum
     Connector
     Declarator
     Terminator
-    [Decision]
+    Decision
     Other
 End Enum

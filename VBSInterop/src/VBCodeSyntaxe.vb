@@ -138,26 +138,25 @@ Class VBCodeSyntaxe
             sb.AppendLine(falseBody)
             sb.AppendLine("End If")
         ElseIf falseBody IsNot Nothing AndAlso falseBody.Length > 0 Then
-            ' arrFalseBody holds the true branch's lines and arrTrueBody the false branch's. Lines
-            ' end with vbCrLf or a bare line feed.
-            Dim arrFalseBody As String() = RemoveEmptyLine(trueBody.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None))
-            Dim arrTrueBody As String() = RemoveEmptyLine(falseBody.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None))
+            ' Lines end with vbCrLf or a bare line feed.
+            Dim arrTrueBody As String() = RemoveEmptyLine(trueBody.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None))
+            Dim arrFalseBody As String() = RemoveEmptyLine(falseBody.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None))
             ' SameArrayText gives 0 when the true lines end with all the false lines, 1 for the
             ' reverse, and -1 otherwise. Trailing lines shared by both branches are then written
             ' once, after End If.
-            Dim iSwitch As Integer = SameArrayText(arrFalseBody, arrTrueBody)
+            Dim iSwitch As Integer = SameArrayText(arrTrueBody, arrFalseBody)
 
             If iSwitch > -1 Then
                 Dim arr1 As String()
                 Dim arr2 As String()
 
                 If iSwitch = 0 Then
-                    arr1 = arrFalseBody
-                    arr2 = arrTrueBody
-                    sb.AppendLine(String.Format("If {0} Then", expression))
-                Else
                     arr1 = arrTrueBody
                     arr2 = arrFalseBody
+                    sb.AppendLine(String.Format("If {0} Then", expression))
+                Else
+                    arr1 = arrFalseBody
+                    arr2 = arrTrueBody
                     sb.AppendLine(String.Format("If Not {0} Then", expression))
                 End If
 
@@ -221,7 +220,7 @@ Class VBCodeSyntaxe
                 Dim s1 As String = arr1(n + i).Trim
                 Dim s2 As String = arr2(i).Trim
 
-                If s1.Trim.Length > 0 OrElse s2.Trim.Length > 0 Then
+                If s1.Length > 0 OrElse s2.Length > 0 Then
                     If s1 <> s2 Then
                         result = -1 'end exploration
                         Diagnostics.Debug.WriteLine(Join(arr1, vbCrLf) & " : " & arr1.Length)
@@ -250,11 +249,7 @@ Class VBCodeSyntaxe
             End If
         Next
 
-        If lst.Count > 0 Then
-            Return lst.ToArray
-        Else
-            Return New String() {}
-        End If
+        Return lst.ToArray
     End Function
 
 

@@ -34,25 +34,11 @@ Namespace Microsoft.Office.Interop.Visio
         visTypeStencil = 2
     End Enum
 
-    Public Interface IVApplication
-        ReadOnly Property ActiveDocument As Document
-    End Interface
-
-    Public Interface IVDocument
-        ReadOnly Property Pages As Pages
-    End Interface
-
-    Public Interface IVShape
-        ReadOnly Property NameU As String
-        Function Cells(ByVal name As String) As Cell
-    End Interface
-
     ''' <summary>
     ''' The host. Events raised while a handler runs wait in a queue and follow when it returns; a
     ''' handler's exception stops at that boundary and goes to standard error.
     ''' </summary>
     Public Class Application
-        Implements IVApplication
 
         Public Event ShapeAdded(ByVal Shape As Shape)
         Public Event BeforeShapeDelete(ByVal Shape As Shape)
@@ -71,7 +57,7 @@ Namespace Microsoft.Office.Interop.Visio
 
         Public ReadOnly Property Documents As Documents
         Public ReadOnly Property CommandBars As Microsoft.Office.Core.CommandBars
-        Public Property ActiveDocument As Document Implements IVApplication.ActiveDocument
+        Public Property ActiveDocument As Document
         Public Property ActivePage As Page
 
         Private Sub Raise(ByVal name As String, ByVal handler As Action)
@@ -171,7 +157,6 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Document
-        Implements IVDocument
 
         Private _title As String = ""
         Private _category As String = ""
@@ -189,7 +174,7 @@ Namespace Microsoft.Office.Interop.Visio
         Public ReadOnly Property Type As VisDocumentTypes
         Public Property Name As String
         Public Property FullName As String
-        Public ReadOnly Property Pages As Pages Implements IVDocument.Pages
+        Public ReadOnly Property Pages As Pages
         Public ReadOnly Property Masters As Masters
 
         Public Property Title As String
@@ -299,7 +284,6 @@ Namespace Microsoft.Office.Interop.Visio
     End Class
 
     Public Class Shape
-        Implements IVShape
 
         Private _page As Page
         Private _cells As New Dictionary(Of String, Cell)(StringComparer.OrdinalIgnoreCase)
@@ -315,7 +299,7 @@ Namespace Microsoft.Office.Interop.Visio
         End Sub
 
         Public ReadOnly Property ID As Integer
-        Public ReadOnly Property NameU As String Implements IVShape.NameU
+        Public ReadOnly Property NameU As String
         Public Property Text As String
 
         Public ReadOnly Property Name As String
@@ -362,7 +346,7 @@ Namespace Microsoft.Office.Interop.Visio
         End Property
 
         ''' <summary>An unknown cell name throws, as in Visio.</summary>
-        Public Function Cells(ByVal name As String) As Cell Implements IVShape.Cells
+        Public Function Cells(ByVal name As String) As Cell
             Dim c As Cell = Nothing
             If Not _cells.TryGetValue(name, c) Then Throw New ArgumentException("No cell named " & name & ".", name)
             Return c
