@@ -51,7 +51,7 @@ Public Class Compile
         ' This title replaces the one set on Load and adds the inspected page's name.
         Me.Text = String.Format("{0} v.{1} - {2}", ProductName, ProductVersion, AppVisio.ActiveDocument.Pages(pagina).Name)
 
-        For Each shape As Microsoft.Office.Interop.Visio.Shape In AppVisio.ActiveDocument.Pages(CInt(txtPagina.Text)).Shapes
+        For Each shape As Microsoft.Office.Interop.Visio.Shape In AppVisio.ActiveDocument.Pages(pagina).Shapes
             novaLista.Add(shape)
         Next
 
@@ -141,14 +141,12 @@ Public Class Compile
         If FolderBrowserDialog1.ShowDialog() <> DialogResult.Cancel Then
             Me.Cursor = Cursors.WaitCursor
 
-            Dim dir As System.IO.DirectoryInfo
             Dim appDir As System.IO.DirectoryInfo
             Dim path As String = FolderBrowserDialog1.SelectedPath
 
             ' Files in the exp folder and its direct subfolders are copied, but only one level
             ' deep, and existing files at the destination are overwritten.
             appDir = New System.IO.DirectoryInfo(String.Format("{0}\exp", SharedCode.AppDir()))
-            dir = New System.IO.DirectoryInfo(path)
 
             For Each subDirectory As System.IO.DirectoryInfo In appDir.GetDirectories()
 
@@ -166,7 +164,7 @@ Public Class Compile
 
             ' The reference note is left out here because the DLL is copied into the same folder.
             ExportFile(path & "\Module1.vb", False)
-            System.IO.File.Copy(SharedCode.AppDir & "\BSFLibrary.dll", path & "\\BSFLibrary.dll", True)
+            System.IO.File.Copy(SharedCode.AppDir & "\BSFLibrary.dll", path & "\BSFLibrary.dll", True)
 
             Me.Cursor = Cursors.Default
 
@@ -197,7 +195,7 @@ Public Class Compile
 
         If Not list Is Nothing Then
             For Each itemError As DebugError In list
-                grdDebug.Rows.Add(IIf(itemError.IsError, "Error", "Warning"), itemError.Name, itemError.Page)
+                grdDebug.Rows.Add(If(itemError.IsError, "Error", "Warning"), itemError.Name, itemError.Page)
             Next
         End If
 

@@ -26,7 +26,7 @@ Public Class NewSimulation
         Variable = 4
     End Enum
 
-    'Stencils used in the model (IMPORTANT: keep this in the same order as "stencilNames" from VbsHelperLibrary)
+    'Stencils used in the model (IMPORTANT: keep this in the same order as "stencilNames" from SharedCode)
     Private Enum StencilEnum
         Main = 0
         [Event] = 1
@@ -141,7 +141,7 @@ Public Class NewSimulation
         Dim decide As Visio.Shape = CreateShape(pageSheet, StencilEnum.Expert, "DECIDE")
         Dim report As Visio.Shape = CreateShape(pageSheet, StencilEnum.Main, "REPORT")
         Dim exec As Visio.Shape = CreateShape(pageSheet, StencilEnum.Event, "EXECUTE")
-        Dim stop1 As Visio.Shape = CreateShape(pageSheet, StencilEnum.Main, "RETURN")
+        Dim returnShape As Visio.Shape = CreateShape(pageSheet, StencilEnum.Main, "RETURN")
         Dim assign As Visio.Shape = CreateShape(pageSheet, StencilEnum.Expert, "ASSIGN")
         ' The flowchart is MAIN, PLAN, IDENTIFY, then DECIDE. False leads to REPORT and RETURN.
         ' True leads to ASSIGN, then EXECUTE, and back to IDENTIFY, which forms the event loop.
@@ -154,7 +154,7 @@ Public Class NewSimulation
         ' IDENTIFY already exists, so no direction is given and this only draws the loop-back
         ' connector.
         exec.AutoConnect(identifyEvent, Visio.VisAutoConnectDir.visAutoConnectDirNone, arrow)
-        report.AutoConnect(stop1, Visio.VisAutoConnectDir.visAutoConnectDirDown, arrow)
+        report.AutoConnect(returnShape, Visio.VisAutoConnectDir.visAutoConnectDirDown, arrow)
 
         newDocument.Pages(1).Name = "Main"
 
@@ -199,7 +199,7 @@ Public Class NewSimulation
                 .Cells("Prop.type").Formula = """numeric"""
                 ' Numeric values go in unquoted as a formula, so "1000" becomes 1000. Alphanumeric
                 ' values are quoted, so "abc" becomes "abc" as a string literal.
-                .Cells("Prop.value").Formula = String.Format("{0}", value)
+                .Cells("Prop.value").Formula = value
             Else
                 .Cells("Prop.type").Formula = """alphanumeric"""
                 .Cells("Prop.value").Formula = String.Format("""{0}""", value)
@@ -299,7 +299,7 @@ Public Class NewSimulation
             Dim nameInGrid As String = TryCast(row.Cells(0).Value, String)
             ' The comparison ignores case and skips the row being edited, so re-entering a cell's
             ' own value is accepted. Only the grid passed in is scanned.
-            If row.Index <> excludeRow AndAlso nameInGrid IsNot Nothing AndAlso String.Compare(nameInGrid.ToString.Trim, nameToCheck, True) = 0 Then
+            If row.Index <> excludeRow AndAlso nameInGrid IsNot Nothing AndAlso String.Compare(nameInGrid.Trim, nameToCheck, True) = 0 Then
                 NameInUse = True
                 Exit For
             End If

@@ -175,7 +175,6 @@ Public NotInheritable Class ThisAddIn
     Private Sub DistributionAssignText(ByVal shape As Shape, ByVal op As String)
         'Handle distribution creation and truncation
         Dim str As String
-        Dim ext As String = Nothing
         ' Only the first letter is capitalized, so "norm" becomes "Norm". A one-character op is
         ' used as it is.
         If op.Length > 1 Then
@@ -185,17 +184,14 @@ Public NotInheritable Class ThisAddIn
         End If
         Select Case op
             Case "norm", "unif"
-                ext = "Prop.arg3"
                 ' For op "norm", id x and arguments 0 and 1, the text is "x = Norm(0, 1)".
                 shape.Text = String.Format("{0} = {1}({2}, {3})", shape.Cells("Prop.id").ResultStr(0), str, _
                                                   shape.Cells("Prop.arg1").ResultStr(0), shape.Cells("Prop.arg2").ResultStr(0))
             Case "tria"
-                ext = "Prop.arg4"
                 shape.Text = String.Format("{0} = {1}({2}, {3}, {4})", shape.Cells("Prop.id").ResultStr(0), str, _
                                                   shape.Cells("Prop.arg1").ResultStr(0), shape.Cells("Prop.arg2").ResultStr(0), shape.Cells("Prop.arg3").ResultStr(0))
             ' Any other operator is shown as a one-argument function.
             Case Else
-                ext = "Prop.arg2"
                 shape.Text = String.Format("{0} = {1}({2})", shape.Cells("Prop.id").ResultStr(0), str, shape.Cells("Prop.arg1").ResultStr(0))
         End Select
 
@@ -299,10 +295,8 @@ Public NotInheritable Class ThisAddIn
 
     ' test whether the opened file is a VBS file.
     Private Function IsBSFSimulation() As Boolean
-        Dim sts As Boolean
         ' Needs an active document. A simulation is recognized by its Category, ignoring case.
-        sts = String.Compare(Application.ActiveDocument.Category, SharedCode.visioCategory, True) = 0
-        Return sts
+        Return String.Compare(Application.ActiveDocument.Category, SharedCode.visioCategory, True) = 0
     End Function
 
     ''' <summary>
@@ -598,14 +592,14 @@ Public NotInheritable Class ThisAddIn
 
     Private Sub CleanPropertiesPrompts(ByVal shape As Shape)
         Dim propertyIndex As Short
-        Dim colletionIndexNumber As Short = CShort(VisSectionIndices.visSectionProp)
+        Dim sectionIndex As Short = CShort(VisSectionIndices.visSectionProp)
         propertyIndex = CShort(VisCellIndices.visCustPropsValue)
-        Dim totalRows As Short = shape.RowCount(colletionIndexNumber)
+        Dim totalRows As Short = shape.RowCount(sectionIndex)
         ' Delete unwanted cell prompts
         For i As Integer = 0 To totalRows - 1
             ' Blanks the prompt of every custom property row. A shape with no rows is left
             ' untouched.
-            Dim cell As Cell = shape.CellsSRC(colletionIndexNumber, CShort(i), propertyIndex)
+            Dim cell As Cell = shape.CellsSRC(sectionIndex, CShort(i), propertyIndex)
             Dim cellName As String = String.Format("{0}.Prompt", cell.LocalName)
             shape.Cells(cellName).Formula = """"""
         Next
