@@ -175,7 +175,8 @@ Public NotInheritable Class CodeComposer
         If isEvent Then
             If eventName.Length > 0 Then
                 If eventList.ContainsInsensitive(eventName) Then
-                    If Not methodList.ContainsInsensitive(VBCodeSyntaxe.NormalizeMethodName(eventName)) Then
+                    Dim methodName As String = VBCodeSyntaxe.NormalizeMethodName(eventName)
+                    If Not methodList.ContainsInsensitive(methodName) Then
                         Dim sb As New Text.StringBuilder
 
                         ' Cleared for each event so VariableExist sees only the globals plus
@@ -195,10 +196,10 @@ Public NotInheritable Class CodeComposer
 
                         ' The event is registered, under its procedure name, before its body is
                         ' generated, so a later page that starts with the same id is rejected.
-                        methodList.Add(VBCodeSyntaxe.NormalizeMethodName(eventName))
+                        methodList.Add(methodName)
 
                         sb.AppendLine(ProcessWayListToCode(wayList))
-                        sbMethods.AppendLine(VBCodeSyntaxe.CreateProcedure(VBCodeSyntaxe.NormalizeMethodName(eventName), sb.ToString))
+                        sbMethods.AppendLine(VBCodeSyntaxe.CreateProcedure(methodName, sb.ToString))
                     Else
                         ' When two pages start with the same event, the first page processed
                         ' keeps the procedure and the other is reported.
